@@ -1,0 +1,4 @@
+Partial Class frmStampe
+    Inherits System.Windows.Forms.Form
+
+End Class
