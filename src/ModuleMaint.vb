@@ -1,0 +1,59 @@
+Imports System.Data.OleDb
+
+Module ModuleMaint
+
+    ' ----- Percorsi e nomi
+    Public AppPath As String            ' cartella del programma, con "\" finale
+    Public MyPath As String             ' cartella del progetto aperto, con "\" finale
+    Public WindowsPath As String        ' cartella di Windows
+    Public ConnIndice As String         ' inizio della stringa di connessione, a cui segue il file
+
+    ' ----- Chiave di protezione, letta una volta all'avvio
+    Public Key_Bit As Boolean
+    Public Key_Stampe As Boolean
+    Public Key_Trial As Boolean
+
+    ''' <summary>
+    ''' Imposta i percorsi e legge la chiave di protezione. Chiamata all'avvio dalla finestra principale.
+    ''' </summary>
+    Public Sub Inizializza()
+        Dim versione As String = ""
+        Dim supervisore As Boolean
+        AppPath = My.Application.Info.DirectoryPath & "\"
+        WindowsPath = Environment.GetFolderPath(Environment.SpecialFolder.Windows)
+        ConnIndice = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source="
+        Leggi_Chiave(versione, Key_Bit, supervisore, Key_Stampe, Key_Trial)
+    End Sub
+
+    ''' <summary>
+    ''' Legge la chiave di protezione collegata; senza chiave tutti i valori restano False.
+    ''' </summary>
+    Public Sub Leggi_Chiave(ByRef CHIAVE As String, ByRef Buser As Boolean, ByRef Bsupervisor As Boolean,
+                            ByRef Badvanced As Boolean, Optional ByRef Btrial As Boolean = False)
+        If Not ChiaveProtezione.Leggi(CHIAVE, Buser, Bsupervisor, Badvanced, Btrial) Then
+            Buser = False
+            Bsupervisor = False
+            Badvanced = False
+            Btrial = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Scala dello schermo rispetto ai 96 dpi; oltre 2 le form usano le icone grandi.
+    ''' </summary>
+    Public Function ScaleForm(ByVal f As Form) As Double
+        Using g As Graphics = f.CreateGraphics()
+            Return g.DpiX / 96
+        End Using
+    End Function
+
+    ' Left e Right di VB, che dentro le form sono nascoste da Form.Left e Form.Right.
+    Public Function MyLeft(ByVal s As Object, ByVal n As Integer) As String
+        Return Left(s & "", n)
+    End Function
+
+    Public Function MyRight(ByVal s As Object, ByVal n As Integer) As String
+        Return Right(s & "", n)
+    End Function
+
+End Module
