@@ -7,6 +7,35 @@ Module ModuleMaint
     Public MyPath As String             ' cartella del progetto aperto, con "\" finale
     Public WindowsPath As String        ' cartella di Windows
     Public ConnIndice As String         ' inizio della stringa di connessione, a cui segue il file
+    Public NomeDataBase As String       ' file del progetto aperto
+    Public Opera_Stampa As String       ' nome di base dei file delle stampe
+    Public NomefilePDF As String        ' PDF aperto da frmPDFLancia
+
+    ' ----- Database: progetto, archivio, quello in uso e quello da cui si copia
+    Public pconn As OleDbConnection
+    Public aconn As OleDbConnection
+    Public MyConn As OleDbConnection
+    Public CopyConn As OleDbConnection
+    Public Opera As Integer             ' IDFabbricato dell'opera
+
+    ' ----- Nodi e alberi scelti
+    Public GbNodePro As TreeNode        ' nodo scelto nell'Indice
+    Public GbNodeArc As TreeNode        ' nodo scelto nell'Archivio
+    Public GbCopyNode As TreeNode       ' nodo da copiare
+    Public GbImmNode As TreeNode        ' scheda di cui frmImmagine mostra l'immagine
+    Public TVCerca_A As TreeView        ' albero in cui cerca frmCercaTesto
+    Public TVCerca_I As TreeView
+
+    ' ----- Indicatori
+    Public flcopyMul As Boolean         ' copia multipla
+    Public flstampa_CDS As Boolean      ' stampa della parte strutturale
+    Public fl_scelta_stampa As Boolean
+    Public fl_Cds As Boolean            ' inserimento da file CDS
+    Public TipoFileCDS As String
+    Public MatCDS_C(,) As Object        ' (n,1) IDComponente dell'archivio, (n,2) 1 se scelto
+    Public MatCDS_S(,) As Object        ' (n,1) IDSchede dell'archivio, (n,2) 1 se scelto
+    Public MaxNumCompo As Integer
+    Public MaxNumSchede As Integer
 
     ' ----- Chiave di protezione, letta una volta all'avvio
     Public Key_Bit As Boolean
