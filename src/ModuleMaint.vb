@@ -68,6 +68,66 @@ Module ModuleMaint
     End Sub
 
     ''' <summary>
+    ''' True quando, senza chiave né prova, l'albero contiene già 20 elementi tra subsistemi,
+    ''' componenti e schede (versione dimostrativa).
+    ''' </summary>
+    Public Function ControlloChiave(ByVal tv As TreeView) As Boolean
+        If Key_Bit Or Key_Stampe Or Key_Trial Then Return False
+        Return ContaElementi(tv.Nodes) >= 20
+    End Function
+
+    Private Function ContaElementi(ByVal nodi As TreeNodeCollection) As Integer
+        Dim n As Integer = 0
+        For Each nodo As TreeNode In nodi
+            Select Case nodo.Tag
+                Case "Subsistemi", "Componenti", "Schede"
+                    n += 1
+            End Select
+            n += ContaElementi(nodo.Nodes)
+        Next
+        Return n
+    End Function
+
+    ''' <summary>Il figlio di parent che ha per Name la chiave (es. id &amp; " IDSub").</summary>
+    Public Function getNodeByVal(ByVal parent As TreeNode, ByVal key As String) As TreeNode
+        Dim trovati() As TreeNode = parent.Nodes.Find(key, False)
+        If trovati.Length = 0 Then Return Nothing
+        Return trovati(0)
+    End Function
+
+    ''' <summary>Mette nella lista tutti i nodi spuntati dell'albero.</summary>
+    Public Sub CountCheckNodes(ByVal tv As TreeView, ByVal lista As List(Of TreeNode))
+        AggiungiSpuntati(tv.Nodes, lista)
+    End Sub
+
+    Private Sub AggiungiSpuntati(ByVal nodi As TreeNodeCollection, ByVal lista As List(Of TreeNode))
+        For Each nodo As TreeNode In nodi
+            If nodo.Checked Then lista.Add(nodo)
+            AggiungiSpuntati(nodo.Nodes, lista)
+        Next
+    End Sub
+
+    ''' <summary>Porta la spunta del nodo su tutti i suoi discendenti.</summary>
+    Public Sub CheckNodes(ByVal nodo As TreeNode, ByVal spunta As Boolean)
+        For Each figlio As TreeNode In nodo.Nodes
+            If figlio.Checked <> spunta Then figlio.Checked = spunta
+            CheckNodes(figlio, spunta)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Aggiunge in Tab_Con_RP o Tab_Con_AN, sul database CopyConn, il legame tra un controllo
+    ''' (IDTabBot) e un requisito o un'anomalia (KeyID).
+    ''' </summary>
+    Public Sub AddInTargetTabANRP(ByVal idTabBot As Double, ByVal tabella As String, ByVal keyId As Double, ByVal flStampa As Boolean)
+        Dim cmd As New OleDbCommand("INSERT INTO " & tabella & " ([IDTabBot], [KeyID], [fl_stampa]) VALUES (?, ?, ?)", CopyConn)
+        cmd.Parameters.AddWithValue("@idtabbot", idTabBot)
+        cmd.Parameters.AddWithValue("@keyid", keyId)
+        cmd.Parameters.AddWithValue("@fl_stampa", flStampa)
+        cmd.ExecuteNonQuery()
+    End Sub
+
+    ''' <summary>
     ''' Scala dello schermo rispetto ai 96 dpi; oltre 2 le form usano le icone grandi.
     ''' </summary>
     Public Function ScaleForm(ByVal f As Form) As Double
