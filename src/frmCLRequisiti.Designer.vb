@@ -1,0 +1,54 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmCLRequisiti
+    Inherits System.Windows.Forms.Form
+
+    'Form esegue l'override del metodo Dispose per pulire l'elenco dei componenti.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Richiesto da Progettazione Windows Form
+    Private components As System.ComponentModel.IContainer
+
+    'NOTA: la procedura che segue è richiesta da Progettazione Windows Form
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.DGVRequisiti = New System.Windows.Forms.DataGridView()
+        CType(Me.DGVRequisiti, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'DGVRequisiti
+        '
+        Me.DGVRequisiti.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
+        Me.DGVRequisiti.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.DGVRequisiti.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.DGVRequisiti.Location = New System.Drawing.Point(0, 0)
+        Me.DGVRequisiti.Name = "DGVRequisiti"
+        Me.DGVRequisiti.Size = New System.Drawing.Size(584, 361)
+        Me.DGVRequisiti.TabIndex = 0
+        '
+        'frmCLRequisiti
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(584, 361)
+        Me.Controls.Add(Me.DGVRequisiti)
+        Me.ForeColor = System.Drawing.Color.DarkBlue
+        Me.MinimizeBox = False
+        Me.Name = "frmCLRequisiti"
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "Classi dei Requisiti"
+        CType(Me.DGVRequisiti, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents DGVRequisiti As System.Windows.Forms.DataGridView
+End Class

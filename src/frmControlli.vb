@@ -1,0 +1,39 @@
+Imports System.Data.OleDb
+
+''' <summary>
+''' Tabella delle procedure di controllo (Tab_Controllo) del database in uso (MyConn).
+''' </summary>
+Public Class frmControlli
+
+    Private ControlliDA As OleDbDataAdapter
+    Private ControlliCB As OleDbCommandBuilder
+    Private ControlliTable As DataTable
+    Private ControlliBS As BindingSource
+
+    Private Sub frmControlli_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ControlliDA = New OleDbDataAdapter("select * from Tab_Controllo", MyConn)
+        ControlliCB = New OleDbCommandBuilder(ControlliDA)
+        ControlliTable = New DataTable
+        ControlliDA.Fill(ControlliTable)
+        ControlliBS = New BindingSource
+        ControlliBS.DataSource = ControlliTable
+        DGVControlli.DataSource = ControlliBS
+        ' La chiave la assegna il database
+        DGVControlli.Columns("ID").ReadOnly = True
+    End Sub
+
+    ''' <summary>
+    ''' Alla chiusura salva le righe aggiunte, cambiate o tolte.
+    ''' </summary>
+    Private Sub frmControlli_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+        Try
+            Me.Validate()
+            DGVControlli.EndEdit()
+            ControlliBS.EndEdit()
+            ControlliDA.Update(ControlliTable)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        End Try
+    End Sub
+
+End Class
