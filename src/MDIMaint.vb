@@ -1,3 +1,5 @@
+Imports System.Data.OleDb
+
 Public Class MDIMaint
 
     ' Callers (Archivio, Indice) count the child windows they open.
@@ -7,12 +9,86 @@ Public Class MDIMaint
         ' ----- Percorsi e chiave di protezione, letti una volta all'avvio
         Inizializza()
         ' ----- I comandi dei pezzi non ancora nel programma restano spenti
-        MenuNuovo.Enabled = False
-        MenuApri.Enabled = False
         MenuImporta.Enabled = False
         MenuArchivio.Enabled = False
         MenuStampe.Enabled = False
-        MenuGenerale.Enabled = False
+        AbilitaProgetto(False)
+    End Sub
+
+    ''' <summary>Accende i comandi che lavorano sul progetto aperto.</summary>
+    Private Sub AbilitaProgetto(ByVal aperto As Boolean)
+        MenuGenerale.Enabled = aperto
+    End Sub
+
+    Private Sub MenuNuovo_Click(sender As Object, e As EventArgs) Handles MenuNuovo.Click
+        Using dialogo As New SaveFileDialog
+            dialogo.Title = "Nuovo progetto"
+            dialogo.Filter = "Progetti (*.mnp)|*.mnp"
+            dialogo.DefaultExt = "mnp"
+            If dialogo.ShowDialog(Me) = DialogResult.OK Then NuovoProgetto(dialogo.FileName)
+        End Using
+    End Sub
+
+    Private Sub MenuApri_Click(sender As Object, e As EventArgs) Handles MenuApri.Click
+        Using dialogo As New OpenFileDialog
+            dialogo.Title = "Apri progetto"
+            dialogo.Filter = "Progetti (*.mnp)|*.mnp"
+            If dialogo.ShowDialog(Me) = DialogResult.OK Then ApriProgetto(dialogo.FileName)
+        End Using
+    End Sub
+
+    ''' <summary>Crea il progetto copiando il modello vuoto, poi lo apre.</summary>
+    Public Sub NuovoProgetto(ByVal file As String)
+        ChiudiProgetto()
+        FileCopy(AppPath & "template\default.set", file)
+        ApriProgetto(file)
+    End Sub
+
+    ''' <summary>
+    ''' Apre il progetto: pconn (e MyConn) sul file, la sua cartella e il nome per le stampe.
+    ''' Un file che non è un progetto viene rifiutato e nessun progetto resta aperto.
+    ''' </summary>
+    Public Function ApriProgetto(ByVal file As String) As Boolean
+        ChiudiProgetto()
+        Dim conn As New OleDbConnection(ConnIndice & file)
+        Try
+            conn.Open()
+            ' l'opera scelta è il primo fabbricato; in un progetto nuovo sarà il numero 1
+            Dim dr As OleDbDataReader = New OleDbCommand("select * from Fabbricati order by IDFabbricato", conn).ExecuteReader()
+            Opera = If(dr.Read(), dr("IDFabbricato"), 1)
+            dr.Close()
+        Catch ex As Exception
+            conn.Close()
+            MsgBox("Impossibile aprire il progetto " & file & vbCrLf & ex.Message, MsgBoxStyle.Exclamation)
+            Return False
+        End Try
+        pconn = conn
+        MyConn = pconn
+        NomeDataBase = file
+        MyPath = IO.Path.GetDirectoryName(IO.Path.GetFullPath(file)) & "\"
+        Opera_Stampa = IO.Path.GetFileNameWithoutExtension(file)
+        Me.Text = "MaintPro - " & file
+        AbilitaProgetto(True)
+        Return True
+    End Function
+
+    ''' <summary>Chiude le finestre del progetto (che salvano alla chiusura) e il database.</summary>
+    Public Sub ChiudiProgetto()
+        For Each figlia As Form In Me.MdiChildren
+            figlia.Close()
+        Next
+        If pconn IsNot Nothing Then pconn.Close()
+        pconn = Nothing
+        MyConn = Nothing
+        NomeDataBase = ""
+        Me.Text = "MaintPro - Piano di Manutenzione"
+        AbilitaProgetto(False)
+    End Sub
+
+    Private Sub MenuGenerale_Click(sender As Object, e As EventArgs) Handles MenuGenerale.Click
+        Dim generale As New frmGenerale
+        generale.MdiParent = Me
+        generale.Show()
     End Sub
 
     Private Sub MenuInformazioni_Click(sender As Object, e As EventArgs) Handles MenuInformazioni.Click
@@ -23,6 +99,10 @@ Public Class MDIMaint
 
     Private Sub MenuEsci_Click(sender As Object, e As EventArgs) Handles MenuEsci.Click
         Me.Close()
+    End Sub
+
+    Private Sub MDIMaint_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        ChiudiProgetto()
     End Sub
 
 End Class
