@@ -36,7 +36,9 @@ Namespace Global.System.Data.OleDb
 
         Public Function ExecuteScalar() As Object
             Using cmd = ToSqlite()
-                Return cmd.ExecuteScalar()
+                Dim valore As Object = cmd.ExecuteScalar()
+                If TypeOf valore Is String Then Return Replace(valore, NulSalvato, vbNullChar)
+                Return valore
             End Using
         End Function
 
@@ -48,10 +50,28 @@ Namespace Global.System.Data.OleDb
         ''' AutoIncrement or AllowDBNull False is set on the columns.
         ''' </summary>
         Friend Function Fill(ByVal table As DataTable) As Integer
+            Dim prima As Integer = table.Rows.Count
             Using cmd = ToSqlite(), adapter As New SqliteDataAdapter(cmd)
-                Return adapter.Fill(table)
+                Dim n As Integer = adapter.Fill(table)
+                For r As Integer = prima To table.Rows.Count - 1
+                    For Each col As DataColumn In table.Columns
+                        Dim valore = table.Rows(r)(col)
+                        If TypeOf valore Is String AndAlso CStr(valore).Contains(NulSalvato) Then
+                            table.Rows(r)(col) = Replace(valore, NulSalvato, vbNullChar)
+                            table.Rows(r).AcceptChanges()
+                        End If
+                    Next
+                Next
+                Return n
             End Using
         End Function
+
+        ''' <summary>
+        ''' Mono.Data.Sqlite reads text only up to its first NUL character, while Access text (a
+        ''' card image kept as one character per byte) may hold NULs: they are stored as this
+        ''' private-use character and given back as NUL.
+        ''' </summary>
+        Friend Const NulSalvato As Char = ChrW(&HE000)
 
         ''' <summary>
         ''' The SQLite command: the SQL in SQLite's dialect, its n-th "?" bound to the n-th value
@@ -61,7 +81,9 @@ Namespace Global.System.Data.OleDb
             Dim count As Integer
             Dim cmd As New SqliteCommand(JetToSqlite(CommandText, count), Connection.Sqlite)
             For i As Integer = 0 To Math.Min(count, Parameters.Values.Count) - 1
-                cmd.Parameters.AddWithValue("@p" & (i + 1), Parameters.Values(i))
+                Dim valore As Object = Parameters.Values(i)
+                If TypeOf valore Is String Then valore = Replace(valore, vbNullChar, NulSalvato)
+                cmd.Parameters.AddWithValue("@p" & (i + 1), valore)
             Next
             Return cmd
         End Function
