@@ -12,7 +12,7 @@ CREATE TABLE Subsistemi (
   nomesubsistema TEXT COLLATE NOCASE,
   descrizione    TEXT,
   Vuoto          INTEGER DEFAULT 0,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -23,7 +23,7 @@ CREATE TABLE Componenti (
   nomecomponente TEXT COLLATE NOCASE,
   IDModello      INTEGER,
   descrizione    TEXT,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -35,7 +35,7 @@ CREATE TABLE Schede (
   descrizione    TEXT,
   usocorretto    TEXT,
   immagine       TEXT,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -46,7 +46,7 @@ CREATE TABLE Des_componenti (
   IDComponente   TEXT COLLATE NOCASE,
   IDFabbricato   INTEGER,
   bottone        TEXT COLLATE NOCASE,
-  titolo         TEXT COLLATE NOCASE,
+  Titolo         TEXT COLLATE NOCASE,
   descrizione    TEXT,
   luogo          TEXT,
   repertorio     TEXT,
