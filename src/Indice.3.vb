@@ -261,7 +261,7 @@ Partial Public Class Indice
     ''' Always records the clicked node. The double click handler depends on this, because
     ''' NodeMouseClick fires before NodeMouseDoubleClick.
     ''' </summary>
-    Private Sub TVIndice_NodeMouseClick(ByVal sender As Object, ByVal e As TreeNodeMouseClickEventArgs)
+    Private Sub TVIndice_NodeMouseClick(ByVal sender As Object, ByVal e As TreeNodeMouseClickEventArgs) Handles TVIndice.NodeMouseClick
         'RESET DEL PANNELLO SCHEDA
         TSPCompoEsci_Click(TSPCompoEsci, New System.EventArgs())
 
@@ -280,7 +280,7 @@ Partial Public Class Indice
         End Select
     End Sub
 
-    Private Sub TVIndice_NodeMouseDoubleClick(ByVal sender As Object, ByVal e As TreeNodeMouseClickEventArgs)
+    Private Sub TVIndice_NodeMouseDoubleClick(ByVal sender As Object, ByVal e As TreeNodeMouseClickEventArgs) Handles TVIndice.NodeMouseDoubleClick
         'SBLOCCO MODIFICHE
         DissociaBindigs()
         TSPCompoImm.Visible = False

@@ -126,7 +126,7 @@ SEXIB:
         ''_________________________________________QUI SUL NODO ROOT ADESSO DEVI INSERIRE I TITOLI PER CIASCUN BOTTONE
         RecB = 0
         For EpRec = 1 To 12
-            If MyBottoni(EpRec, 0) = "Null" Then GoTo SEXIB
+            If MyBottoni(EpRec, 0) = "Null" Then GoTo SEXIB2
 
             ' With fl_Verde set, the loop stops at B_isdi. That group and every button after it in
             ' the model order are left out of the tree.
@@ -169,7 +169,7 @@ SEXIB:
             Next
 
 FineAG:
-SEXIB:
+SEXIB2:
         Next EpRec
 
         With TVCompoI
@@ -203,7 +203,7 @@ SEXIB:
     ''' TabBottoniBS and docks the matching TLPBot panels inside SplitContCompo. The Tags
     ''' "Componente", "CBottoni" and "CTitoli" are never set by Riempi_TVCompo_Schede.
     ''' </summary>
-    Private Sub TVCompo_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs)
+    Private Sub TVCompo_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles TVCompoI.NodeMouseClick
 
         ' This is called before the bindings are dropped and the filters moved, while the record
         ' shown until now is still current.

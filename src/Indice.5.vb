@@ -211,7 +211,7 @@ Partial Public Class Indice
         End With
     End Sub
 
-    Private Sub TSPOperaEsci_Click(sender As Object, e As EventArgs)
+    Private Sub TSPOperaEsci_Click(sender As Object, e As EventArgs) Handles TSPOperaEsci.Click
 
         With SplitContOpera
             ' The edit panel is emptied and hidden before AggiornaDataBase saves.
@@ -223,7 +223,7 @@ Partial Public Class Indice
 
     End Sub
 
-    Private Sub BTNRight1_Click(sender As Object, e As EventArgs)
+    Private Sub BTNRight1_Click(sender As Object, e As EventArgs) Handles BTNRight1.Click
 
         With SplitContBottoni
             .Panel1Collapsed = True
@@ -233,14 +233,14 @@ Partial Public Class Indice
 
     End Sub
 
-    Private Sub BTNLeft2_Click(sender As Object, e As EventArgs)
+    Private Sub BTNLeft2_Click(sender As Object, e As EventArgs) Handles BTNLeft2.Click
         With SplitContBottoni
             .Panel1Collapsed = False
             .Panel2Collapsed = True
         End With
     End Sub
 
-    Private Sub BTNRight3_Click(sender As Object, e As EventArgs)
+    Private Sub BTNRight3_Click(sender As Object, e As EventArgs) Handles BTNRight3.Click
 
         With SplitContBottoni
             .Panel1Collapsed = True
@@ -248,7 +248,7 @@ Partial Public Class Indice
         End With
     End Sub
 
-    Private Sub BTNLeft4_Click(sender As Object, e As EventArgs)
+    Private Sub BTNLeft4_Click(sender As Object, e As EventArgs) Handles BTNLeft4.Click
 
         With SplitContBottoni
             .Panel1Collapsed = False
@@ -274,7 +274,7 @@ Partial Public Class Indice
         End With
     End Sub
 
-    Private Sub TBTitolo_LostFocus(sender As Object, e As EventArgs)
+    Private Sub TBTitolo_LostFocus(sender As Object, e As EventArgs) Handles TBTitolo.LostFocus
         With TBTitolo
             GbNodePro.Text = .Text
             Dim PDttag As Object = GbNodePro.Tag
@@ -301,7 +301,7 @@ Partial Public Class Indice
         End With
     End Sub
 
-    Private Sub TBBot1Nome_LostFocus(sender As Object, e As EventArgs)
+    Private Sub TBBot1Nome_LostFocus(sender As Object, e As EventArgs) Handles TBBot1Nome.LostFocus
         With TBBot1Nome
             NodeBotClick.Text = .Text
             LabelBot1Nome.Text = .Text
@@ -309,7 +309,7 @@ Partial Public Class Indice
         End With
     End Sub
 
-    Private Sub TBBot3Nome_LostFocus(sender As Object, e As EventArgs)
+    Private Sub TBBot3Nome_LostFocus(sender As Object, e As EventArgs) Handles TBBot3Nome.LostFocus
         With TBBot3Nome
             NodeBotClick.Text = .Text
             LabelBot3Nome.Text = .Text
@@ -318,7 +318,7 @@ Partial Public Class Indice
     End Sub
 
 
-    Private Sub ComboBox3ClReq_SelectionChangeCommitted(sender As Object, e As EventArgs)
+    Private Sub ComboBox3ClReq_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles ComboBox3ClReq.SelectionChangeCommitted
         Dim currentRows() As DataRow
         ' Val turns the node Name into the key, and a non-numeric Name gives 0. Only the in-memory
         ' CompoDesTable row changes; nothing is saved here.
@@ -623,7 +623,7 @@ Partial Public Class Indice
         End If
     End Sub
 
-    Private Sub BTNReq_Click(sender As Object, e As EventArgs)
+    Private Sub BTNReq_Click(sender As Object, e As EventArgs) Handles BTNReq.Click
         Dim curValue As Integer = ComboBox3ClReq.SelectedValue
         Dim frmCLRequisiti As New frmCLRequisiti
         frmCLRequisiti.ShowDialog()

@@ -105,7 +105,7 @@ Partial Public Class Indice
 
     Private NodX_OP As TreeNode
     Private NodeBotClick As TreeNode
-    Private myRTBcmenu As RenvevikContextMenu.RtbContextMenu
+    Private myRTBcmenu As RenvevikContextMenu.RtbContextMenu = New RenvevikContextMenu.RtbContextMenu()
 
     'Dichirazione Dataset DatagridView
     Private OperaDA As OleDbDataAdapter
