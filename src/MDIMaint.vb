@@ -69,6 +69,9 @@ Public Class MDIMaint
         Opera_Stampa = IO.Path.GetFileNameWithoutExtension(file)
         Me.Text = "MaintPro - " & file
         AbilitaProgetto(True)
+        ' l'indice del progetto (Archivio lavora sulla sua istanza predefinita)
+        Indice.MdiParent = Me
+        Indice.Show()
         Return True
     End Function
 

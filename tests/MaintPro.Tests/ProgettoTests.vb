@@ -16,7 +16,7 @@ Public Class ProgettoTests
         Assert.Equal("B_isdi", Valore(file, "select bottone6 from Modelli where PrimaryKey = 8"))
         Assert.Equal(6L, Valore(file, "select count(*) from Bottoni"))
         Assert.Equal(1L, Valore(file, "select count(*) from Tab_CL_Requisiti where ID_Req = 1"))
-        Assert.Equal(0L, Valore(file, "select count(*) from Fabbricati"))
+        Assert.Equal(1L, Valore(file, "select count(*) from Fabbricati"))
         Principale().ChiudiProgetto()
     End Sub
 
@@ -45,7 +45,8 @@ Public Class ProgettoTests
         Dim conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
         conn.Open()
         Dim cmd = conn.CreateCommand()
-        cmd.CommandText = "insert into Fabbricati (IDOpera, datacostru, dataristru) values ('Scuola', '2001-02-03 00:00:00', '2005-06-07 00:00:00')"
+        ' l'opera che l'Indice ha creato aprendo il progetto nuovo
+        cmd.CommandText = "update Fabbricati set IDOpera = 'Scuola', datacostru = '2001-02-03 00:00:00', dataristru = '2005-06-07 00:00:00' where IDFabbricato = 1"
         cmd.ExecuteNonQuery()
         conn.Close()
         Principale().ApriProgetto(file)
