@@ -144,7 +144,7 @@ Partial Public Class Indice
         End With
 
         With ComboBox3ClReq
-            .DataSource = New BindingSource(myDictionary, Nothing)
+            .DataSource = New BindingSource With {.DataSource = myDictionary}
             .DisplayMember = "Value"
             .ValueMember = "Key"
         End With
@@ -170,7 +170,9 @@ Partial Public Class Indice
         End With
 
 
-        MyCombo.DataSource = New BindingSource(myDictionary, Nothing)
+        ' The list is given through DataSource: Mono's BindingSource(list, member) fails on an
+        ' empty dictionary (a lookup table with no rows).
+        MyCombo.DataSource = New BindingSource With {.DataSource = myDictionary}
         MyCombo.DisplayMember = "Value"
         MyCombo.ValueMember = "Key"
 

@@ -4,6 +4,21 @@ Partial Public Class Indice
     Inherits System.Windows.Forms.Form
 
 #Region "Albero e caselle di testo"
+    Public Sub New()
+        InitializeComponent()
+        ' i pannelli si legano ogni volta a voci diverse: i legami tolti vanno spenti
+        SpegniLegamiTolti(Me)
+    End Sub
+
+    ''' <summary>
+    ''' La form è disegnata per uno schermo grande: sotto Mono le tabelle dei pannelli vanno
+    ''' ridotte a parte (ScalaTabelle), come .NET fa da sé.
+    ''' </summary>
+    Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
+        MyBase.ScaleControl(factor, specified)
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then ScalaTabelle(Me, factor)
+    End Sub
+
     ''' <summary>
     ''' L'albero è OwnerDrawText: senza questo disegno i nomi dei nodi non si vedono. Il nodo
     ''' scelto ha lo sfondo verde chiaro, come nell'Archivio.

@@ -145,4 +145,45 @@ Module ModuleMaint
         Return Right(s & "", n)
     End Function
 
+    ''' <summary>
+    ''' Adatta allo schermo le misure fisse delle righe e colonne delle tabelle (TableLayoutPanel)
+    ''' dentro ctrl. .NET lo fa da sé quando adatta la form (AutoScale); Mono riduce le caselle ma
+    ''' non queste misure, e le righe in percentuale restano senza spazio.
+    ''' </summary>
+    Public Sub ScalaTabelle(ByVal ctrl As Control, ByVal fattore As SizeF)
+        For Each figlio As Control In ctrl.Controls
+            If TypeOf figlio Is TableLayoutPanel Then
+                For Each stile As ColumnStyle In CType(figlio, TableLayoutPanel).ColumnStyles
+                    If stile.SizeType = SizeType.Absolute Then stile.Width *= fattore.Width
+                Next
+                For Each stile As RowStyle In CType(figlio, TableLayoutPanel).RowStyles
+                    If stile.SizeType = SizeType.Absolute Then stile.Height *= fattore.Height
+                Next
+            End If
+            ScalaTabelle(figlio, fattore)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Mono toglie un legame (DataBindings.Clear o Remove) dalla lista del controllo ma lo lascia
+    ''' attaccato: il legame tolto continua a scrivere nella sua riga quello che il controllo mostra
+    ''' dopo (il titolo o la cadenza di un'altra voce). Qui, per i controlli dentro ctrl, ogni legame
+    ''' viene spento un attimo prima di essere tolto.
+    ''' </summary>
+    Public Sub SpegniLegamiTolti(ByVal ctrl As Control)
+        For Each figlio As Control In ctrl.Controls
+            AddHandler figlio.DataBindings.CollectionChanging, AddressOf SpegniLegami
+            SpegniLegamiTolti(figlio)
+        Next
+    End Sub
+
+    Private Sub SpegniLegami(ByVal sender As Object, ByVal e As System.ComponentModel.CollectionChangeEventArgs)
+        If e.Action = System.ComponentModel.CollectionChangeAction.Add Then Exit Sub
+        Dim legami As IEnumerable = If(e.Action = System.ComponentModel.CollectionChangeAction.Remove, {e.Element}, sender)
+        For Each legame As Binding In legami
+            legame.DataSourceUpdateMode = DataSourceUpdateMode.Never
+            legame.ControlUpdateMode = ControlUpdateMode.Never
+        Next
+    End Sub
+
 End Module
