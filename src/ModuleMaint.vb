@@ -120,10 +120,13 @@ Module ModuleMaint
     ''' (IDTabBot) e un requisito o un'anomalia (KeyID).
     ''' </summary>
     Public Sub AddInTargetTabANRP(ByVal idTabBot As Double, ByVal tabella As String, ByVal keyId As Double, ByVal flStampa As Boolean)
-        Dim cmd As New OleDbCommand("INSERT INTO " & tabella & " ([IDTabBot], [KeyID], [fl_stampa]) VALUES (?, ?, ?)", CopyConn)
+        ' solo i legami ai requisiti (Tab_Con_RP) hanno fl_stampa
+        Dim conStampa As Boolean = (tabella = "Tab_Con_RP")
+        Dim cmd As New OleDbCommand("INSERT INTO " & tabella & " ([IDTabBot], [KeyID]" _
+            & If(conStampa, ", [fl_stampa]) VALUES (?, ?, ?)", ") VALUES (?, ?)"), CopyConn)
         cmd.Parameters.AddWithValue("@idtabbot", idTabBot)
         cmd.Parameters.AddWithValue("@keyid", keyId)
-        cmd.Parameters.AddWithValue("@fl_stampa", flStampa)
+        If conStampa Then cmd.Parameters.AddWithValue("@fl_stampa", flStampa)
         cmd.ExecuteNonQuery()
     End Sub
 

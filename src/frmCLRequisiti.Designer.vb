@@ -29,7 +29,6 @@ Partial Class frmCLRequisiti
         Me.DGVRequisiti.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.DGVRequisiti.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.DGVRequisiti.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.DGVRequisiti.EditMode = System.Windows.Forms.DataGridViewEditMode.EditOnEnter
         Me.DGVRequisiti.Location = New System.Drawing.Point(0, 0)
         Me.DGVRequisiti.Name = "DGVRequisiti"
         Me.DGVRequisiti.Size = New System.Drawing.Size(584, 361)

@@ -30,6 +30,11 @@ Public Class frmCLRequisiti
             Me.Validate()
             DGVRequisiti.EndEdit()
             RequisitiBS.EndEdit()
+            ' la griglia di Mono lascia una riga vuota dove è andato il primo testo scritto
+            ' nella riga nuova: non è un dato
+            For Each riga As DataRow In RequisitiTable.Select("Descrizione is null and ClEsigenza is null", "", DataViewRowState.Added)
+                riga.Delete()
+            Next
             RequisitiDA.Update(RequisitiTable)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)

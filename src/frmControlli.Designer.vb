@@ -29,7 +29,6 @@ Partial Class frmControlli
         Me.DGVControlli.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.DGVControlli.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.DGVControlli.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.DGVControlli.EditMode = System.Windows.Forms.DataGridViewEditMode.EditOnEnter
         Me.DGVControlli.Location = New System.Drawing.Point(0, 0)
         Me.DGVControlli.Name = "DGVControlli"
         Me.DGVControlli.Size = New System.Drawing.Size(584, 361)

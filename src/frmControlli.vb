@@ -30,6 +30,11 @@ Public Class frmControlli
             Me.Validate()
             DGVControlli.EndEdit()
             ControlliBS.EndEdit()
+            ' la griglia di Mono lascia una riga vuota dove è andato il primo testo scritto
+            ' nella riga nuova: non è un dato
+            For Each riga As DataRow In ControlliTable.Select("Descrizione is null and Codice is null", "", DataViewRowState.Added)
+                riga.Delete()
+            Next
             ControlliDA.Update(ControlliTable)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)

@@ -29,7 +29,6 @@ Partial Class frmDitte
         Me.DGVDitte.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.DGVDitte.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.DGVDitte.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.DGVDitte.EditMode = System.Windows.Forms.DataGridViewEditMode.EditOnEnter
         Me.DGVDitte.Location = New System.Drawing.Point(0, 0)
         Me.DGVDitte.Name = "DGVDitte"
         Me.DGVDitte.Size = New System.Drawing.Size(584, 361)

@@ -30,6 +30,11 @@ Public Class frmDitte
             Me.Validate()
             DGVDitte.EndEdit()
             DitteBS.EndEdit()
+            ' la griglia di Mono lascia una riga vuota dove è andato il primo testo scritto
+            ' nella riga nuova: non è un dato
+            For Each riga As DataRow In DitteTable.Select("Descrizione is null and Codice is null", "", DataViewRowState.Added)
+                riga.Delete()
+            Next
             DitteDA.Update(DitteTable)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)

@@ -11,9 +11,15 @@ Public Class frmPDFLancia
             MsgBox("File non trovato: " & NomefilePDF, MsgBoxStyle.Exclamation, "MaintPro")
             Exit Sub
         End If
+        ' il programma esterno non conosce le "\" che il programma accetta
+        Dim percorso As String = Replace(NomefilePDF, "\", "/")
         Try
-            ' il programma esterno non conosce le "\" che il programma accetta
-            Process.Start(New ProcessStartInfo(Replace(NomefilePDF, "\", "/")) With {.UseShellExecute = True})
+            Try
+                Process.Start(New ProcessStartInfo(percorso) With {.UseShellExecute = True})
+            Catch ex As System.ComponentModel.Win32Exception
+                ' Mono non passa un documento al programma del sistema: lo si chiede a xdg-open
+                Process.Start(New ProcessStartInfo("xdg-open", """" & percorso & """") With {.UseShellExecute = False})
+            End Try
         Catch ex As Exception
             MsgBox("Impossibile aprire " & NomefilePDF & ": " & ex.Message, MsgBoxStyle.Exclamation, "MaintPro")
         End Try
