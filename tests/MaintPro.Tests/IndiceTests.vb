@@ -376,7 +376,7 @@ Public Class IndiceTests
         End Using
         Clic(Ind().TVIndice, Nodo(Ind().TVIndice, "1 IDSche"), True)
         Assert.True(Ind().TSPCompoImm.Visible)
-        ConDialogo(Of frmImmagine)(Sub() Ind().TSPCompoImm.PerformClick(), Sub(f) f.CaricaFile(png))
+        Assert.Empty(Messaggi(Sub() ConDialogo(Of frmImmagine)(Sub() Ind().TSPCompoImm.PerformClick(), Sub(f) f.CaricaFile(png))))
         ' il campo, letto e riscritto con FilePut come fanno le stampe, ridà il file
         Dim cmd = Activator.CreateInstance(pconn.GetType().Assembly.GetType("System.Data.OleDb.OleDbCommand"), "select immagine from Schede", pconn)
         Dim copia = png & ".copia"
@@ -385,12 +385,14 @@ Public Class IndiceTests
         FileClose(1)
         Assert.Equal(IO.File.ReadAllBytes(png), IO.File.ReadAllBytes(copia))
 
-        ConDialogo(Of frmImmagine)(Sub() Ind().TSPCompoImm.PerformClick(),
+        Dim rosso As Integer
+        Assert.Empty(Messaggi(Sub() ConDialogo(Of frmImmagine)(Sub() Ind().TSPCompoImm.PerformClick(),
                                    Sub(f)
-                                       Assert.Equal(Drawing.Color.Red.ToArgb(), CType(f.PBImmagine.Image, Drawing.Bitmap).GetPixel(3, 2).ToArgb())
+                                       rosso = CType(f.PBImmagine.Image, Drawing.Bitmap).GetPixel(3, 2).ToArgb()
                                        f.BTNRimuovi.PerformClick()
                                        Assert.Null(f.PBImmagine.Image)
-                                   End Sub)
+                                   End Sub)))
+        Assert.Equal(Drawing.Color.Red.ToArgb(), rosso)
         Assert.IsType(Of DBNull)(Valore(file, "select immagine from Schede"))
         Principale().ChiudiProgetto()
     End Sub
