@@ -145,4 +145,48 @@ Module ModuleMaint
         Return Right(s & "", n)
     End Function
 
+    ' ----- Stampe (frmStampe)
+
+    ''' <summary>
+    ''' Svuota le tabelle di lavoro delle stampe che i Crea_Tabella_* riempiono soltanto con
+    ''' INSERT: Stampa_Temp e Stampa_Sub.
+    ''' </summary>
+    Public Sub PulisciTabelle()
+        Dim cmd As New OleDbCommand("Delete * from Stampa_Temp", pconn)
+        cmd.ExecuteNonQuery()
+        cmd.CommandText = "Delete * from Stampa_Sub"
+        cmd.ExecuteNonQuery()
+    End Sub
+
+    ''' <summary>
+    ''' Il testo di Stringa che segue Dopo (dall'inizio se Dopo è "") fino a Prima (alla fine se
+    ''' Prima è "" o non c'è); "" se Dopo non c'è.
+    ''' </summary>
+    Public Function Estrae_Stringa(ByVal Stringa As String, ByVal Dopo As String, ByVal Prima As String) As String
+        Dim inizio As Integer = 1
+        If Dopo <> "" Then
+            inizio = InStr(Stringa, Dopo)
+            If inizio = 0 Then Return ""
+            inizio += Len(Dopo)
+        End If
+        Dim fine As Integer = 0
+        If Prima <> "" Then fine = InStr(inizio, Stringa, Prima)
+        If fine = 0 Then fine = Len(Stringa) + 1
+        Return Mid(Stringa, inizio, fine - inizio)
+    End Function
+
+    Public Function EsisteFile(ByVal NomeFile As String) As Boolean
+        Return System.IO.File.Exists(NomeFile)
+    End Function
+
+    ''' <summary>
+    ''' Il file temporaneo in cui le stampe scrivono l'immagine di una scheda: sempre lo stesso,
+    ''' cancellato a ogni chiamata perché FilePut non accorcia un file più lungo.
+    ''' </summary>
+    Public Function TempFileImmagine() As String
+        Dim NomeFile As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "MaintPro_immagine.tmp")
+        If System.IO.File.Exists(NomeFile) Then System.IO.File.Delete(NomeFile)
+        Return NomeFile
+    End Function
+
 End Module

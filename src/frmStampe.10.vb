@@ -418,10 +418,9 @@ Partial Public Class frmStampe
                                 End If
 
                                 ' This block is not nested under Ck_fv_co. Specialist checks are
-                                ' written whenever Ck_fv_in_dit is checked, even with Ck_fv_co
-                                ' cleared. Ck_fv_in_dit also selects the specialist integrity
-                                ' checks further down.
-                                If Ck_fv_in_dit.Checked Then
+                                ' written whenever Ck_fv_co_dit is checked, even with Ck_fv_co
+                                ' cleared.
+                                If Ck_fv_co_dit.Checked Then
                                     'CONTROLLI PER ISOLAMENTO - DISINFESTAZIONE - RICICLAGGIO
 
                                     'VERIFICHE A CARICO DEL PERSONALE SPECIALIZZATO A SECONDA DEL TIPO DI UTILIZZO DELLA SCHEDA

@@ -444,9 +444,9 @@ Partial Public Class frmStampe
 
                                 End If
 
-                                ' Specialist checks (Utente=false) are added when Ck_av_in_dit is
+                                ' Specialist checks (Utente=false) are added when Ck_av_co_dit is
                                 ' checked.
-                                If Ck_av_in_dit.Checked = True Then
+                                If Ck_av_co_dit.Checked = True Then
                                     ' PRENDO I BOTTONI CONTROLLI
                                     ' nr = 1  dal personale specializzato
                                     ' nr = 0 dall'utente

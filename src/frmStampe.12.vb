@@ -228,9 +228,9 @@ Partial Public Class frmStampe
                                         .Parameters.AddWithValue("@NomeScheda", dsc("NomeSchede"))
                                         .Parameters.AddWithValue("@Descrizione_Sche", dsc("Descrizione"))
                                         .Parameters.AddWithValue("@UsoCorretto", dsc("UsoCorretto"))
-                                        ' The image is copied only when Ck_av_imm is checked.
+                                        ' The image is copied only when Ck_ar_imm is checked.
                                         ' Otherwise an empty string goes in, not DBNull.
-                                        If Ck_av_imm.Checked = True Then
+                                        If Ck_ar_imm.Checked = True Then
                                             .Parameters.AddWithValue("@Immagine", dsc("Immagine"))
                                         Else
                                             .Parameters.AddWithValue("@Immagine", "")
@@ -376,7 +376,7 @@ Partial Public Class frmStampe
 
                                 End If
                                 '************************************************ CONTROLLI DAL PERSONALE SPECIALIZZATO*************************************
-                                If Ck_ar_in_dit.Checked = True Then
+                                If Ck_ar_co_dit.Checked = True Then
                                     ' Specialist checks for this sheet, in Titolo order. They have
                                     ' the same layout as the user checks above, with Utente=false.
                                     Stringa_N_it = "select * from Tab_Bottoni where IDBottoni='B_cont' and IDSchede = ? and Utente=false  order by Titolo"
@@ -434,9 +434,9 @@ Partial Public Class frmStampe
                                                 ' Fixed label for rows done by specialists.
                                                 .Parameters.AddWithValue("@Utente", "dal personale specializzato")
                                                 ' The specialist check description is copied only
-                                                ' when Ck_av_co_des is checked. Otherwise an empty
+                                                ' when Ck_ar_co_des is checked. Otherwise an empty
                                                 ' string is stored.
-                                                If Ck_av_co_des.Checked = True Then
+                                                If Ck_ar_co_des.Checked = True Then
                                                     .Parameters.AddWithValue("@descrizione", dsao("Descrizione"))
                                                 Else
                                                     .Parameters.AddWithValue("@descrizione", "")
@@ -520,8 +520,8 @@ Partial Public Class frmStampe
                                                     .Parameters.AddWithValue("@titolo", dsao("Titolo"))
                                                     .Parameters.AddWithValue("@Utente", "dall'utente")
                                                     ' For B_inma rows the description depends on
-                                                    ' Ck_av_in_des, both for users and for specialists.
-                                                    If Ck_av_in_des.Checked = True Then
+                                                    ' Ck_ar_in_des, both for users and for specialists.
+                                                    If Ck_ar_in_des.Checked = True Then
                                                         .Parameters.AddWithValue("@descrizione", dsao("Descrizione"))
                                                     Else
                                                         .Parameters.AddWithValue("@descrizione", "")
@@ -598,7 +598,7 @@ Partial Public Class frmStampe
                                                     .Parameters.AddWithValue("@NBottone", nome_sch & "/" & desc_riga)
                                                     .Parameters.AddWithValue("@titolo", dsao("Titolo"))
                                                     .Parameters.AddWithValue("@Utente", "dal personale specializzato")
-                                                    If Ck_av_in_des.Checked = True Then
+                                                    If Ck_ar_in_des.Checked = True Then
                                                         .Parameters.AddWithValue("@descrizione", dsao("Descrizione"))
                                                     Else
                                                         .Parameters.AddWithValue("@descrizione", "")

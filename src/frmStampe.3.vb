@@ -408,7 +408,7 @@ Errore:     ' This is how to trap a run-time error
     ''' <summary>
     ''' Copies the template chosen by flstampa_CDS to MyPath &amp; Opera_Stampa &amp; "_gen.RTF",
     ''' overwriting any earlier copy. Then it builds the table and passes the copy to
-    ''' TALNOFENRtfTag. The template itself is never passed on.
+    ''' MIANORtfTag. The template itself is never passed on.
     ''' </summary>
     Private Sub cmd_gen_Click()
 
@@ -437,7 +437,7 @@ Errore:     ' This is how to trap a run-time error
 
         Crea_Tabella_GEN()
 
-        TALNOFENRtfTag(Nomefile)
+        MIANORtfTag(Nomefile)
 
         Lab_gen.Text = MyLeft(Nomefile, 3) & " ... \" & Opera_Stampa & "_gen.RTF"
         Lab_gen.Visible = True
@@ -474,7 +474,7 @@ Errore:
 
         Crea_Tabella_MM()
 
-        TALNOFENRtfTag(Nomefile)
+        MIANORtfTag(Nomefile)
 
         Lab_mm.Text = MyLeft(Nomefile, 3) & " ... \" & Opera_Stampa & "_mm.RTF"
         Lab_mm.Visible = True
@@ -514,7 +514,7 @@ Errore:
 
         Crea_Tabella_MU()
 
-        TALNOFENRtfTag(Nomefile)
+        MIANORtfTag(Nomefile)
 
         Lab_mu.Text = MyLeft(Nomefile, 3) & " ... \" & Opera_Stampa & "_mu.RTF"
         Lab_mu.Visible = True
@@ -552,7 +552,7 @@ Errore:
 
         Crea_Tabella_PC()
 
-        TALNOFENRtfTag(Nomefile)
+        MIANORtfTag(Nomefile)
 
         ' "_pp.RTF" has the same length as "_pc.RTF", so the test matches this file's name. With
         ' the 7-character suffix, the label is shortened once Opera_Stampa exceeds 13 characters.
@@ -598,7 +598,7 @@ Errore:
 
         Crea_Tabella_PI()
 
-        TALNOFENRtfTag(Nomefile)
+        MIANORtfTag(Nomefile)
         ' The label is shortened once Opera_Stampa exceeds 13 characters (20 minus the 7-character
         ' suffix).
         If Len(Opera_Stampa & "_pi.RTF") > 20 Then
@@ -641,7 +641,7 @@ Errore:
 
         Crea_Tabella_PP()
 
-        TALNOFENRtfTag(Nomefile)
+        MIANORtfTag(Nomefile)
 
         If Len(Opera_Stampa & "_pp.RTF") > 20 Then
             Lab_sp.Text = MyLeft(Nomefile, 3) & " ... " & MyRight(Opera_Stampa & "_pp.RTF", 7)

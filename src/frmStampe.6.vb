@@ -742,9 +742,8 @@ Partial Public Class frmStampe
                                     ckschesecondcont.Close()
                                 End If
                                 '               INTERVENTO
-                                If Ck_mm_in_dit.Checked = True Then
-                                    ' Firm controls (Utente=false) are gated by Ck_mm_in_dit, the
-                                    ' same box that gates firm improvements at 800.
+                                If Ck_mm_co_dit.Checked = True Then
+                                    ' Firm controls (Utente=false) are gated by Ck_mm_co_dit.
                                     condition = "select * from Tab_Bottoni where IDBottoni='B_cont' and IDSchede = " & CStr(cksch("idschede")) & " and Utente=false " & _
                                      " order by Titolo"
                                     Dim ComandoScheT As New OleDbCommand(condition, pconn)

@@ -201,22 +201,31 @@ CREATE TABLE Stampa_Temp (
   Diagnostica_D    TEXT,
   Req_N            TEXT,
   Requisito_T      TEXT,
-  Requisito_D      TEXT);
+  Requisito_D      TEXT,
+  Costo            TEXT);
 
--- Their fillers are not in the code: only the columns the code reads.
+-- Filled by Crea_Tabella_GEN and Crea_Tabella_Costi: the columns the code reads, then the
+-- columns the report templates print.
 CREATE TABLE Stampa_Costi (
   IDKey         INTEGER PRIMARY KEY AUTOINCREMENT,
-  IDInserimento INTEGER);
+  IDInserimento INTEGER,
+  DataIniziale  TEXT,
+  DataFinale    TEXT,
+  Totale        TEXT);
 
 CREATE TABLE STAMPA_GEN (
   IDKey    INTEGER PRIMARY KEY AUTOINCREMENT,
   IDPagina TEXT COLLATE NOCASE,
   ndom     INTEGER,
-  idunita  TEXT);
+  idunita  TEXT,
+  Titolo   TEXT,
+  Descrizione TEXT);
 
 CREATE TABLE STAMPA_SOG (
   IDKey    INTEGER PRIMARY KEY AUTOINCREMENT,
-  soggetto TEXT COLLATE NOCASE);
+  soggetto TEXT COLLATE NOCASE,
+  Nominativo TEXT,
+  Indirizzo  TEXT);
 
 CREATE TABLE STAMPA_ELENCO (
   IDKey        INTEGER PRIMARY KEY AUTOINCREMENT,
@@ -224,7 +233,12 @@ CREATE TABLE STAMPA_ELENCO (
   Ordine       INTEGER,
   IDFabbricato TEXT,
   CSub         TEXT,
-  CComp        TEXT);
+  CComp        TEXT,
+  Codice       TEXT,
+  Nome         TEXT);
 
 CREATE TABLE STAMPA_TESTATA (
-  IDKey INTEGER PRIMARY KEY AUTOINCREMENT);
+  IDKey  INTEGER PRIMARY KEY AUTOINCREMENT,
+  Topera TEXT,
+  Studio TEXT,
+  Data   TEXT);

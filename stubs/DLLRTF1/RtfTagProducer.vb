@@ -267,7 +267,7 @@ Namespace Global.DLLRTF1
         Private Shared Function ImmagineAppunti(ByVal W As Long, ByVal H As Long) As String
             Dim img As Image = Nothing
             Try
-                img = System.Windows.Forms.Clipboard.GetImage()
+                img = Clipboard.GetImage()
             Catch
                 img = Nothing
             End Try
