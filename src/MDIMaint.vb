@@ -11,13 +11,13 @@ Public Class MDIMaint
         ' ----- I comandi dei pezzi non ancora nel programma restano spenti
         MenuImporta.Enabled = False
         MenuArchivio.Enabled = False
-        MenuStampe.Enabled = False
         AbilitaProgetto(False)
     End Sub
 
     ''' <summary>Accende i comandi che lavorano sul progetto aperto.</summary>
     Private Sub AbilitaProgetto(ByVal aperto As Boolean)
         MenuGenerale.Enabled = aperto
+        MenuStampe.Enabled = aperto
     End Sub
 
     Private Sub MenuNuovo_Click(sender As Object, e As EventArgs) Handles MenuNuovo.Click
@@ -89,6 +89,12 @@ Public Class MDIMaint
         Dim generale As New frmGenerale
         generale.MdiParent = Me
         generale.Show()
+    End Sub
+
+    Private Sub MenuStampe_Click(sender As Object, e As EventArgs) Handles MenuStampe.Click
+        Dim stampe As New frmStampe
+        stampe.MdiParent = Me
+        stampe.Show()
     End Sub
 
     Private Sub MenuInformazioni_Click(sender As Object, e As EventArgs) Handles MenuInformazioni.Click

@@ -36,7 +36,7 @@ Namespace Global.System.Data.OleDb
 
         Public Function ExecuteScalar() As Object
             Using cmd = ToSqlite()
-                Return cmd.ExecuteScalar()
+                Return DaSqlite(cmd.ExecuteScalar())
             End Using
         End Function
 
@@ -49,8 +49,32 @@ Namespace Global.System.Data.OleDb
         ''' </summary>
         Friend Function Fill(ByVal table As DataTable) As Integer
             Using cmd = ToSqlite(), adapter As New SqliteDataAdapter(cmd)
-                Return adapter.Fill(table)
+                Dim n As Integer = adapter.Fill(table)
+                For Each row As DataRow In table.Rows
+                    For Each col As DataColumn In table.Columns
+                        If TypeOf row(col) Is String AndAlso CStr(row(col)).Contains(Nul) Then
+                            row(col) = DaSqlite(row(col))
+                            row.AcceptChanges()
+                        End If
+                    Next
+                Next
+                Return n
             End Using
+        End Function
+
+        ' Mono.Data.Sqlite reads a text only up to its first NUL character, and a card picture kept
+        ' as text has many: text goes to SQLite with each NUL as the private-use character Nul, and
+        ' comes back with NUL again.
+        Private Shared ReadOnly Nul As String = ChrW(&HF000)
+
+        Friend Shared Function VersoSqlite(ByVal value As Object) As Object
+            If TypeOf value Is String Then Return CStr(value).Replace(ChrW(0), Nul)
+            Return value
+        End Function
+
+        Friend Shared Function DaSqlite(ByVal value As Object) As Object
+            If TypeOf value Is String Then Return CStr(value).Replace(Nul, ChrW(0))
+            Return value
         End Function
 
         ''' <summary>
@@ -61,7 +85,7 @@ Namespace Global.System.Data.OleDb
             Dim count As Integer
             Dim cmd As New SqliteCommand(JetToSqlite(CommandText, count), Connection.Sqlite)
             For i As Integer = 0 To Math.Min(count, Parameters.Values.Count) - 1
-                cmd.Parameters.AddWithValue("@p" & (i + 1), Parameters.Values(i))
+                cmd.Parameters.AddWithValue("@p" & (i + 1), VersoSqlite(Parameters.Values(i)))
             Next
             Return cmd
         End Function

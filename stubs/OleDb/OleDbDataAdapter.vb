@@ -69,7 +69,7 @@ Namespace Global.System.Data.OleDb
                             If Not (autoNumber AndAlso String.Equals(col.ColumnName, key, StringComparison.OrdinalIgnoreCase)) Then
                                 cols.Add("[" & col.ColumnName & "]")
                                 marks.Add("?")
-                                cmd.Parameters.AddWithValue("?", row(col))
+                                cmd.Parameters.AddWithValue("?", OleDbCommand.VersoSqlite(row(col)))
                             End If
                         Next
                         cmd.CommandText = "INSERT INTO [" & name & "] (" & String.Join(", ", cols) & ") VALUES (" & String.Join(", ", marks) & ")"
@@ -77,7 +77,7 @@ Namespace Global.System.Data.OleDb
                         For Each col As DataColumn In table.Columns
                             If Not Object.Equals(row(col, DataRowVersion.Original), row(col)) Then
                                 cols.Add("[" & col.ColumnName & "] = ?")
-                                cmd.Parameters.AddWithValue("?", row(col))
+                                cmd.Parameters.AddWithValue("?", OleDbCommand.VersoSqlite(row(col)))
                             End If
                         Next
                         cmd.Parameters.AddWithValue("?", row(key, DataRowVersion.Original))
