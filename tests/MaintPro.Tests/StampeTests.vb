@@ -106,4 +106,134 @@ Public Class StampeTests
         Principale().ChiudiProgetto()
     End Sub
 
+    <Fact>
+    Public Sub CostiNelPeriodoConIlTotaleEFineAnteriorAInizioRifiutata()
+        Dim file = ProgettoConElementi()
+        ' un controllo che scade dopo il periodo
+        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
+            conn.Open()
+            Dim cmd = conn.CreateCommand()
+            cmd.CommandText = "update Tab_Bottoni set Scadenza = '2025-03-01 00:00:00' where IDTabBot = 3"
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim stampe = ApriStampe()
+        stampe.TSBDisattiva.PerformClick()
+        stampe.Ck_Costi.Checked = True
+        stampe.DTP_DI.Value = #1/1/2024#
+        stampe.DTP_DF.Value = #12/31/2024#
+
+        ' una data finale prima di quella iniziale è rifiutata e torna a oggi
+        Dim testi = Messaggi(Sub() stampe.DTP_DF.Value = #12/1/2023#)
+        Assert.Equal({"La Data finale deve essere maggiore di quella iniziale!"}, testi.ToArray())
+        Assert.Equal(Date.Today, stampe.DTP_DF.Value.Date)
+        stampe.DTP_DF.Value = #12/31/2024#
+
+        Assert.Empty(Messaggi(Sub() stampe.TSBGo.PerformClick()))
+
+        Dim testo = Documento("_costi.RTF")
+        ' 100 ogni 12 mesi dal 10/01 al 31/12: 100 x 356 / 360
+        Assert.Contains("Sc-001/Cn-001 Controllo ditta Generico", testo)
+        Assert.Contains("Costo: 98.89", testo)
+        Assert.Contains("Sc-004/In-002 Intervento utente Aria", testo)
+        Assert.DoesNotContain("Controllo utente Generico", testo)
+        Assert.DoesNotContain("Diagnostica", testo)
+        Assert.Contains("Periodo: 01/01/2024 - 12/31/2024, totale: 8,108.89", testo)
+        stampe.TSPEsci.PerformClick()
+        Principale().ChiudiProgetto()
+    End Sub
+
+    <Fact>
+    Public Sub UnicoFileUnisceLeStampeInOrdineEFaIlPdf()
+        ProgettoConElementi()
+        Dim stampe = ApriStampe()
+        stampe.TSBDisattiva.PerformClick()
+        stampe.Ck_si.Checked = True
+        stampe.Ck_gen.Checked = True
+        stampe.Check_pdf.Checked = True
+        Assert.True(stampe.Check_unico.Checked)
+
+        Assert.Empty(Messaggi(Sub() stampe.TSBGo.PerformClick()))
+
+        Dim tot = Documento("_tot.RTF")
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(tot, "\\rtf1").Count)
+        Dim gen = tot.IndexOf("RELAZIONE GENERALE"), pi = tot.IndexOf("SOTTOPROGRAMMA DEGLI INTERVENTI")
+        Assert.True(gen > 0 And pi > gen)
+        Assert.Contains("\page", tot.Substring(gen, pi - gen))
+        Assert.Contains("Sc-001/In-001 Intervento ditta Generico", tot)
+        Assert.EndsWith("}", tot.TrimEnd())
+        Dim pdf = MyPath & Opera_Stampa & "_tot.pdf"
+        Assert.True(IO.File.Exists(pdf))
+        Assert.StartsWith("%PDF", IO.File.ReadAllText(pdf))
+        Assert.Contains("_tot.RTF", stampe.Lab_InStampa.Text)
+
+        ' di nuovo Go: i file già fatti si riuniscono senza rifarli
+        IO.File.Delete(MyPath & Opera_Stampa & "_tot.RTF")
+        IO.File.WriteAllText(MyPath & Opera_Stampa & "_pi.RTF", "{\rtf1 gi\'e0 stampato}")
+        stampe.Check_unico.Checked = True
+        Dim testi = Messaggi(Sub() stampe.TSBGo.PerformClick(), DialogResult.Yes)
+        Assert.Equal({"Vuoi utilizzare i file di stampa esistenti?"}, testi.ToArray())
+        tot = Documento("_tot.RTF")
+        Assert.Contains("RELAZIONE GENERALE", tot)
+        Assert.Contains("gi\'e0 stampato", tot)
+        stampe.TSPEsci.PerformClick()
+        Principale().ChiudiProgetto()
+    End Sub
+
+    <Fact>
+    Public Sub PianoStrutturaleStampaConIModelliNtcSoloISottosistemiStrutturali()
+        ProgettoConElementi()
+        Dim stampe = ApriStampe()
+        Try
+            stampe.Option2.Checked = True
+            Assert.True(flstampa_CDS)
+            Assert.False(stampe.Ck_fv.Checked Or stampe.Ck_av.Checked Or stampe.Ck_ar.Checked)
+
+            Assert.Empty(Stampa(stampe, "Ck_si", "Ck_gen"))
+
+            Dim testo = Documento("_pi.RTF")
+            Assert.Contains("SOTTOPROGRAMMA DEGLI INTERVENTI - PARTE STRUTTURALE DELL'OPERA", testo)
+            Assert.Contains("Su-001 Strutture portanti", testo)
+            Assert.Contains("Sc-001/In-001 Intervento ditta Strutturale", testo)
+            Assert.DoesNotContain("Impianto elettrico", testo)
+            testo = Documento("_gen.RTF")
+            Assert.Contains("PARTE STRUTTURALE", testo)
+            Assert.Contains("Co-001 Pilastri", testo)
+            Assert.DoesNotContain("Quadro generale", testo)
+        Finally
+            flstampa_CDS = False
+            stampe.TSPEsci.PerformClick()
+            Principale().ChiudiProgetto()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LImmagineDellaSchedaArrivaNelDocumento()
+        ProgettoConElementi()
+        Dim bmp As New Drawing.Bitmap(40, 20)
+        bmp.SetPixel(3, 3, Drawing.Color.Red)
+        Dim png = IO.Path.GetTempFileName()
+        bmp.Save(png, Drawing.Imaging.ImageFormat.Png)
+        ' come la scrive frmImmagine: i byte del file letti con FileGet come testo
+        Dim valore As String = Space(FileLen(png))
+        Dim num = FreeFile()
+        FileOpen(num, png, OpenMode.Binary, OpenAccess.Read)
+        FileGet(num, valore)
+        FileClose(num)
+        Dim cmd = Activator.CreateInstance(pconn.GetType().Assembly.GetType("System.Data.OleDb.OleDbCommand"), "update Schede set immagine = ? where IDSchede = 1 or IDSchede = 4", pconn)
+        cmd.Parameters.AddWithValue("@immagine", valore)
+        cmd.ExecuteNonQuery()
+        Dim stampe = ApriStampe()
+
+        Assert.Empty(Stampa(stampe, "Ck_mm", "Ck_ar", "Ck_ar_imm"))
+
+        Dim esadecimale = BitConverter.ToString(IO.File.ReadAllBytes(png)).Replace("-", "").ToLower()
+        For Each testo In {Documento("_mm.RTF"), Documento("_ar.RTF")}
+            Dim immagine = Text.RegularExpressions.Regex.Match(testo, "\{\\pict\\pngblip\\picw40\\pich20\\picwgoal600\\pichgoal300\s+([0-9a-f\s]+)\}")
+            Assert.True(immagine.Success)
+            Assert.Equal(esadecimale, Text.RegularExpressions.Regex.Replace(immagine.Groups(1).Value, "\s", ""))
+        Next
+        stampe.TSPEsci.PerformClick()
+        Principale().ChiudiProgetto()
+    End Sub
+
 End Class
