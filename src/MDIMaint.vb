@@ -65,7 +65,7 @@ Public Class MDIMaint
         pconn = conn
         MyConn = pconn
         NomeDataBase = file
-        MyPath = IO.Path.GetDirectoryName(IO.Path.GetFullPath(file)) & "\"
+        MyPath = IO.Path.GetDirectoryName(IO.Path.GetFullPath(file)) & IO.Path.DirectorySeparatorChar
         Opera_Stampa = IO.Path.GetFileNameWithoutExtension(file)
         Me.Text = "MaintPro - " & file
         AbilitaProgetto(True)

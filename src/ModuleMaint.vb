@@ -4,7 +4,7 @@ Module ModuleMaint
 
     ' ----- Percorsi e nomi
     Public AppPath As String            ' cartella del programma, con "\" finale
-    Public MyPath As String             ' cartella del progetto aperto, con "\" finale
+    Public MyPath As String             ' cartella del progetto aperto, con il separatore finale ("\" su Windows)
     Public WindowsPath As String        ' cartella di Windows
     Public ConnIndice As String         ' inizio della stringa di connessione, a cui segue il file
     Public NomeDataBase As String       ' file del progetto aperto

@@ -11,7 +11,7 @@ Public Class ProgettoTests
         Assert.Same(pconn, MyConn)
         Assert.Equal("prova", Opera_Stampa)
         Assert.Equal(1, Opera)
-        Assert.EndsWith("\", MyPath)
+        Assert.EndsWith(IO.Path.DirectorySeparatorChar, MyPath)
         Assert.Contains(file, Principale().Text)
         Assert.Equal("B_isdi", Valore(file, "select bottone6 from Modelli where PrimaryKey = 8"))
         Assert.Equal(6L, Valore(file, "select count(*) from Bottoni"))
