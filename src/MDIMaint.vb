@@ -9,7 +9,6 @@ Public Class MDIMaint
         ' ----- Percorsi e chiave di protezione, letti una volta all'avvio
         Inizializza()
         ' ----- I comandi dei pezzi non ancora nel programma restano spenti
-        MenuImporta.Enabled = False
         MenuArchivio.Enabled = False
         MenuStampe.Enabled = False
         AbilitaProgetto(False)
@@ -30,11 +29,19 @@ Public Class MDIMaint
     End Sub
 
     Private Sub MenuApri_Click(sender As Object, e As EventArgs) Handles MenuApri.Click
-        Using dialogo As New OpenFileDialog
-            dialogo.Title = "Apri progetto"
-            dialogo.Filter = "Progetti (*.mnp)|*.mnp"
-            If dialogo.ShowDialog(Me) = DialogResult.OK Then ApriProgetto(dialogo.FileName)
-        End Using
+        Dim cerca As New ClassCerca
+        cerca.DefaultExt = "mnp"
+        cerca.DefaultCaption = "Apri progetto"
+        cerca.Main()
+        If cerca.MioFile <> "" Then ApriProgetto(cerca.MioFile)
+    End Sub
+
+    Private Sub MenuImporta_Click(sender As Object, e As EventArgs) Handles MenuImporta.Click
+        Dim cerca As New ClassCerca
+        cerca.DefaultExt = "mdb"
+        cerca.DefaultCaption = "Importa progetto precedente"
+        cerca.Main()
+        If cerca.MioFile <> "" Then ImportaProgetto(cerca.MioFile)
     End Sub
 
     ''' <summary>Crea il progetto copiando il modello vuoto, poi lo apre.</summary>
@@ -70,6 +77,24 @@ Public Class MDIMaint
         Me.Text = "MaintPro - " & file
         AbilitaProgetto(True)
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Importa un progetto precedente: ImportaAltroProgetto scrive accanto al file il progetto
+    ''' nuovo (stesso nome, .mnp) e lo chiude; qui lo si apre come fa Apri.
+    ''' </summary>
+    Public Function ImportaProgetto(ByVal file As String) As Boolean
+        ' Importa usa pconn per il progetto nuovo: quello aperto va chiuso prima
+        ChiudiProgetto()
+        NomeDataBase = file
+        Try
+            ImportaAltroProgetto()
+        Catch ex As Exception
+            ChiudiProgetto()
+            MsgBox("Impossibile importare il progetto " & file & vbCrLf & ex.Message, MsgBoxStyle.Exclamation)
+            Return False
+        End Try
+        Return ApriProgetto(NomeDataBase)
     End Function
 
     ''' <summary>Chiude le finestre del progetto (che salvano alla chiusura) e il database.</summary>

@@ -145,4 +145,21 @@ Module ModuleMaint
         Return Right(s & "", n)
     End Function
 
+    ' ----- Scelta di un file (ClassCerca, frmCerca)
+    Public MyExten As String            ' estensione dei file offerti, senza punto (es. "mnp")
+    Public MiaCaption As String         ' titolo della finestra di scelta
+    Public MyFile As String             ' file scelto, "" se la scelta è annullata
+
+    ''' <summary>
+    ''' Svuota le tabelle di lavoro delle stampe sul progetto aperto. Le tabelle generali
+    ''' (STAMPA_GEN, STAMPA_SOG, STAMPA_ELENCO, STAMPA_TESTATA) restano: Crea_Tabella_GEN le
+    ''' riempie prima di ogni stampa.
+    ''' </summary>
+    Public Sub PulisciTabelle()
+        For Each tabella As String In {"Stampa_Temp", "Stampa_Sub", "Stampa_RP_Schede", "Stampa_Costi"}
+            Dim cmd As New OleDbCommand("DELETE FROM " & tabella, pconn)
+            cmd.ExecuteNonQuery()
+        Next
+    End Sub
+
 End Module
