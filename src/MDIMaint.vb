@@ -29,20 +29,23 @@ Public Class MDIMaint
     End Sub
 
     Private Sub MenuApri_Click(sender As Object, e As EventArgs) Handles MenuApri.Click
-        Dim cerca As New ClassCerca
-        cerca.DefaultExt = "mnp"
-        cerca.DefaultCaption = "Apri progetto"
-        cerca.Main()
-        If cerca.MioFile <> "" Then ApriProgetto(cerca.MioFile)
+        Dim file As String = CercaFile("mnp", "Apri progetto")
+        If file <> "" Then ApriProgetto(file)
     End Sub
 
     Private Sub MenuImporta_Click(sender As Object, e As EventArgs) Handles MenuImporta.Click
-        Dim cerca As New ClassCerca
-        cerca.DefaultExt = "mdb"
-        cerca.DefaultCaption = "Importa progetto precedente"
-        cerca.Main()
-        If cerca.MioFile <> "" Then ImportaProgetto(cerca.MioFile)
+        Dim file As String = CercaFile("mdb", "Importa progetto precedente")
+        If file <> "" Then ImportaProgetto(file)
     End Sub
+
+    ''' <summary>Fa scegliere un file con ClassCerca; "" se la scelta è annullata.</summary>
+    Private Function CercaFile(ByVal estensione As String, ByVal titolo As String) As String
+        Dim cerca As New ClassCerca
+        cerca.DefaultExt = estensione
+        cerca.DefaultCaption = titolo
+        cerca.Main()
+        Return cerca.MioFile
+    End Function
 
     ''' <summary>Crea il progetto copiando il modello vuoto, poi lo apre.</summary>
     Public Sub NuovoProgetto(ByVal file As String)
