@@ -177,7 +177,9 @@ Partial Public Class frmStampe
             If Check_pdf.Checked = True Then
                 ' il PDF accanto al file unico, scritto da LibreOffice senza interfaccia
                 Dim FileTot As String = Replace(NomeTot, "\", "/")
-                Dim Conversione As New ProcessStartInfo("libreoffice", "--headless --convert-to pdf --outdir """ & System.IO.Path.GetDirectoryName(FileTot) & """ """ & FileTot & """")
+                ' con un profilo a parte, perché non passi a un LibreOffice già aperto (che non lo scriverebbe)
+                Dim Profilo As String = "-env:UserInstallation=file://" & Replace(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "MaintPro_pdf"), "\", "/")
+                Dim Conversione As New ProcessStartInfo("libreoffice", Profilo & " --headless --convert-to pdf --outdir """ & System.IO.Path.GetDirectoryName(FileTot) & """ """ & FileTot & """")
                 Conversione.UseShellExecute = False
                 Process.Start(Conversione).WaitForExit()
             End If

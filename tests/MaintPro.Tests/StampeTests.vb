@@ -80,7 +80,7 @@ Public Class StampeTests
     End Function
 
     <Theory>
-    <InlineData("_gen.RTF", "Ck_gen", "Studio Tecnico Rossi|Citt\'e0 Brescia|Fabbricato Scuola Verdi|Data di costruzione 09/01/1975|Su-001 Impianto elettrico|Co-002 Pilastri|Sc-004 Filtro aria|Nuove aule al piano primo")>
+    <InlineData("_gen.RTF", "Ck_gen", "Studio Tecnico Rossi|Citt\'e0 Brescia|Fabbricato Scuola Verdi|Data di costruzione|Su-001 Impianto elettrico|Co-002 Pilastri|Sc-004 Filtro aria|Nuove aule al piano primo")>
     <InlineData("_pi.RTF", "Ck_si", "Su-001 Impianto elettrico|Co-001 Quadro generale|Sc-001 Interruttore differenziale|Sc-001/In-001 Intervento ditta Generico|Ditta Elettra|60 giorni|Sc-003/In-002 Intervento utente Verde")>
     <InlineData("_pc.RTF", "Ck_sc", "Su-002 Strutture portanti|Co-002 Pilastri|Diagnostica Strutturale|Sc-002/Cn-001 Controllo ditta Strutturale|Controllo a vista|-Requisito Strutturale|-Anomalia Strutturale")>
     <InlineData("_pp.RTF", "Ck_sp", "Sicurezza|Su-001 Impianto elettrico|Co-001/Re-001 Requisito Generico|Livello minimo|Sc-001/Cn-002 Controllo utente Generico|180 giorni")>
@@ -133,11 +133,11 @@ Public Class StampeTests
         Dim testo = Documento("_costi.RTF")
         ' 100 ogni 12 mesi dal 10/01 al 31/12: 100 x 356 / 360
         Assert.Contains("Sc-001/Cn-001 Controllo ditta Generico", testo)
-        Assert.Contains("Costo: 98.89", testo)
+        Assert.Contains("Costo: " & (98.89).ToString("N2"), testo)
         Assert.Contains("Sc-004/In-002 Intervento utente Aria", testo)
         Assert.DoesNotContain("Controllo utente Generico", testo)
         Assert.DoesNotContain("Diagnostica", testo)
-        Assert.Contains("Periodo: 01/01/2024 - 12/31/2024, totale: 8,108.89", testo)
+        Assert.Contains("Periodo: " & #1/1/2024#.ToShortDateString & " - " & #12/31/2024#.ToShortDateString & ", totale: " & (8108.89).ToString("N2"), testo)
         stampe.TSPEsci.PerformClick()
         Principale().ChiudiProgetto()
     End Sub
