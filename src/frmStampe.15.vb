@@ -34,7 +34,7 @@ Partial Public Class frmStampe
         Next
 
         'pagine: localizzazione, consistenza e dati generali di ogni opera (l'unità è l'opera)
-        For Each Pagina As String() In New String()() {New String() {"P_loca", "Città", "citta", "Via", "via", "Provincia", "prov"},
+        For Each Pagina As String() In New String()() {New String() {"P_loca", "Città", "citta", "Indirizzo", "via", "Provincia", "prov"},
                                                         New String() {"P_cons", "Fabbricato", "IDOpera", "Descrizione", "descrizione"},
                                                         New String() {"P_dage", "Data di costruzione", "datacostru", "Data di ristrutturazione", "dataristru"}}
             Dim ndom As Integer = 0
