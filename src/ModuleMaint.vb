@@ -52,6 +52,9 @@ Module ModuleMaint
         WindowsPath = Environment.GetFolderPath(Environment.SpecialFolder.Windows)
         ConnIndice = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source="
         Leggi_Chiave(versione, Key_Bit, supervisore, Key_Stampe, Key_Trial)
+        ' ----- L'archivio resta aperto per tutta la sessione
+        aconn = New OleDbConnection(ConnIndice & AppPath & "Template/archivio.arc")
+        aconn.Open()
     End Sub
 
     ''' <summary>
@@ -143,6 +146,19 @@ Module ModuleMaint
 
     Public Function MyRight(ByVal s As Object, ByVal n As Integer) As String
         Return Right(s & "", n)
+    End Function
+
+    ' ----- Archivio
+
+    ''' <summary>Versione dell'archivio aperto su aconn, letta dalla tabella Versione.</summary>
+    Public Function ControllaVersioneArchivio() As String
+        ControllaVersioneArchivio = ""
+        Dim cmd As New OleDbCommand("select * from Versione", aconn)
+        Dim dr As OleDbDataReader = cmd.ExecuteReader
+        While dr.Read
+            ControllaVersioneArchivio = dr("Versione").ToString
+        End While
+        dr.Close()
     End Function
 
 End Module
