@@ -94,7 +94,7 @@ Partial Public Class Archivio
 #Region "Doppio Click e Click su TreeView"
 
     'verifica il click dalla tvarchivio
-    Private Sub TVArchivio_NodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs)
+    Private Sub TVArchivio_NodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TVArchivio.NodeMouseClick
 
         ' The exit button handler runs before the clicked node is stored in GbNodeArc.
         TSPCompoEsci_Click(TSPCompoEsci, New System.EventArgs)
@@ -116,7 +116,7 @@ Partial Public Class Archivio
 
     End Sub
     'verifica il doppio click dalla tvarchivio
-    Private Sub TVArchivio_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs)
+    Private Sub TVArchivio_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TVArchivio.NodeMouseDoubleClick
 
         DissociaBindigs()
 

@@ -3,7 +3,7 @@ Imports System.Data.OleDb
 Partial Public Class Archivio
     Inherits Form
 
-    Private Sub TVCompo_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs)
+    Private Sub TVCompo_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles TVCompoA.NodeMouseClick
         ' This runs before the node and bindings change, so it still sees the panel of the
         ' previously clicked item.
         AggiornaDataBase()
@@ -535,6 +535,9 @@ Partial Public Class Archivio
                 MySelected = myDR("descrizione").ToString
             End If
         End While
+        ' Su Mono una BindingSource su un dizionario vuoto non si crea: una voce vuota di chiave 0
+        ' (nessuna ditta o procedura) tiene la lista piena.
+        If myCBitem.Count = 0 Then myCBitem.Add("0", "")
 
         With MyCombo
             .DataSource = New BindingSource(myCBitem, Nothing)

@@ -27,7 +27,7 @@ Partial Public Class Archivio
 
 #Region " TreeBottoni Management"
 
-    Private Sub TSPOperaEsci_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSPOperaEsci_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPOperaEsci.Click
 
         With SplitContOpera
             .Panel2.Controls.Clear()
@@ -41,7 +41,7 @@ Partial Public Class Archivio
     ''' The right buttons show Panel2 and the left buttons show Panel1, so exactly one panel of
     ''' SplitContBottoni is visible at a time.
     ''' </summary>
-    Private Sub BTNRight1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTNRight1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNRight1.Click
 
         With SplitContBottoni
             .Panel1Collapsed = True
@@ -50,7 +50,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub BTNLeft2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTNLeft2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNLeft2.Click
 
         With SplitContBottoni
             .Panel1Collapsed = False
@@ -59,7 +59,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub BTNRight3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTNRight3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNRight3.Click
 
         With SplitContBottoni
             .Panel1Collapsed = True
@@ -68,7 +68,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub BTNLeft4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTNLeft4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNLeft4.Click
 
         With SplitContBottoni
             .Panel1Collapsed = False
@@ -77,7 +77,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub BTNRight5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTNRight5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNRight5.Click
 
         With SplitContBottoni
             .Panel1Collapsed = True
@@ -90,7 +90,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub BTNLeft6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTNLeft6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNLeft6.Click
         With SplitContBottoni
             .Panel1Collapsed = False
             .Panel2Collapsed = True
@@ -100,7 +100,7 @@ Partial Public Class Archivio
 
 #Region "TBTextBox Management"
 
-    Private Sub TBTitolo_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TBTitolo_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TBTitolo.LostFocus
 
         With TBTitolo
             GbNodeArc.Text = .Text
@@ -120,7 +120,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub TBTitoloS_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TBTitoloS_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TBTitoloS.LostFocus
 
         With TBTitoloS
             GbNodeArc.Text = .Text
@@ -131,7 +131,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub TBBot1Nome_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TBBot1Nome_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TBBot1Nome.LostFocus
 
         With TBBot1Nome
             ' NodeBotClick must be set before this box loses focus. The name is mirrored on the
@@ -142,7 +142,7 @@ Partial Public Class Archivio
         End With
     End Sub
 
-    Private Sub TBBot3Nome_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TBBot3Nome_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TBBot3Nome.LostFocus
 
         With TBBot3Nome
             NodeBotClick.Text = .Text
@@ -151,7 +151,7 @@ Partial Public Class Archivio
         End With
     End Sub
 
-    Private Sub ComboBox3ClReq_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComboBox3ClReq_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox3ClReq.SelectionChangeCommitted
         ' Val reads only leading digits, so a node name without them selects PrimaryKey = 0. Only
         ' the in-memory rows of CompoDesTable change here.
         Dim rs As DataRow() = CompoDesTable.Select("PrimaryKey = " & Val(NodeBotClick.Name.ToString()) & "")
@@ -160,7 +160,7 @@ Partial Public Class Archivio
         Next
     End Sub
 
-    Private Sub TBBot5Nome_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TBBot5Nome_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TBBot5Nome.LostFocus
 
         With TBBot5Nome
             NodeBotClick.Text = .Text
@@ -170,7 +170,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub ComboBox5Pro_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComboBox5Pro_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox5Pro.LostFocus
         ' The conversion runs before the Try, so only failures in writing the row or saving are
         ' swallowed. On failure the combo keeps its displayed value.
         Dim NewData As Integer = ComboBox5Pro.SelectedValue
@@ -182,7 +182,7 @@ Partial Public Class Archivio
         End Try
     End Sub
 
-    Private Sub ComboBox5Dittao_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComboBox5Dittao_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox5Ditta.LostFocus
         Dim NewData As Integer = ComboBox5Ditta.SelectedValue
         Try
             TabRow("Ditta") = NewData
@@ -192,14 +192,14 @@ Partial Public Class Archivio
         End Try
     End Sub
 
-    Private Sub DateTimePicker5_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub DateTimePicker5_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DateTimePicker5.TextChanged
 
         ' Short date format follows the current culture.
         TBBot5Sca.Text = DateTimePicker5.Value.ToShortDateString
 
     End Sub
 
-    Private Sub ComboBox5Cad_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ComboBox5Cad_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox5Cad.SelectedIndexChanged
         ' These two cadences have no schedule, so duration and period are forced to 0 and locked.
         ' The match is on display text, so renaming those entries disables this. Setting Value to
         ' 0 throws if Minimum is above 0.
@@ -214,7 +214,7 @@ Partial Public Class Archivio
         End If
     End Sub
 
-    Private Sub BTN5An_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTN5An_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN5An.Click
         Dim dialogo As New frmControlli
         ' MyConn points at aconn only while the modal dialog is open. ShowDialog blocks, and pconn
         ' is restored afterwards. If the dialog throws, MyConn stays on aconn.
@@ -224,7 +224,7 @@ Partial Public Class Archivio
         MyConn = pconn
     End Sub
 
-    Private Sub BTN5Ditte_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTN5Ditte_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN5Ditte.Click
         Dim dialogo As New frmDitte
         MyConn = aconn
         dialogo.ShowDialog()
@@ -393,7 +393,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub ComboBox6Req_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComboBox6Req_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox6Req.SelectionChangeCommitted
 
         Dim NodeIndex As Double = Val(NodeBotClick.Name)
 
@@ -412,7 +412,7 @@ Partial Public Class Archivio
 
     End Sub
 
-    Private Sub ComboBox6An_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ComboBox6An_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox6An.SelectionChangeCommitted
 
         Dim NodeIndex As Double = Val(NodeBotClick.Name)
 
@@ -429,7 +429,7 @@ Partial Public Class Archivio
     End Sub
 
 
-    Private Sub BTN6DelReq_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub BTN6DelReq_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BTN6DelReq.Click
 
         Dim NodeIndex As Double = Val(NodeBotClick.Name)
 
@@ -446,7 +446,7 @@ Partial Public Class Archivio
     End Sub
 
 
-    Private Sub BTN6DelAn_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub BTN6DelAn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BTN6DelAn.Click
 
         Dim NodeIndex As Double = Val(NodeBotClick.Name)
 
@@ -462,7 +462,7 @@ Partial Public Class Archivio
     End Sub
 
 
-    Private Sub ListView6Req_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ListView6Req_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListView6Req.LostFocus
 
         Dim strCom As String
 
@@ -522,7 +522,7 @@ Partial Public Class Archivio
     End Sub
 
 
-    Private Sub TBBot5Euro_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TBBot5Euro_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TBBot5Euro.LostFocus
         Dim fEuro As Single
         Try
             fEuro = Convert.ToSingle(TBBot5Euro.Text)

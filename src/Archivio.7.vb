@@ -399,6 +399,115 @@ Partial Public Class Archivio
     End Sub
 
     ''' <summary>
+    ''' Come AddCompo per le schede: aggiunge sotto id_idcompo la scheda idscheda, se non c'è già,
+    ''' con descrizione, uso corretto e immagine presi dalla sorgente. Una scheda nuova riceve la
+    ''' sua riga di Fine Vita; una scheda copiata riceve le voci e i legami di id_idscheda_arc.
+    ''' </summary>
+    Private Function AddScheda(ByRef idscheda) As Boolean
+        AddScheda = False
+        Try
+            SchedeBS.Filter = "IDComponente = '" & id_idcompo & "' and nomeschede = " & "'" & idscheda & "'"
+            With SchedeTable
+                .DefaultView.RowFilter = SchedeBS.Filter
+                If .DefaultView.Count = 0 Then
+                    Dim row As DataRow = .Rows.Add()
+                    row("IDComponente") = id_idcompo
+                    row("nomeschede") = idscheda
+                    row("descrizione") = descrizione_sche_arc & ""
+                    row("usocorretto") = usocorretto_sche_arc & ""
+                    row("immagine") = immagine_sche_arc & ""
+                    SchedeDA.Update(SchedeTable)
+                    SchedeDA.Fill(SchedeTable)
+
+                    id_idscheda = .Compute("MAX(IDSchede)", "")
+                    Dim AggIDInserimento() As DataRow = .Select("IDSchede = '" & id_idscheda & "'")
+                    Dim k As Integer
+                    For k = 0 To AggIDInserimento.Length - 1
+                        AggIDInserimento(k)("IDInserimento") = id_idscheda
+                    Next
+                    AddScheda = True
+                    If fl_addscheda Then
+                        AggiungiFineVita()
+                    Else
+                        Dim NuoviBot As Dictionary(Of String, Object) = CopiaRigheArc("Tab_Bottoni", "IDTabBot", "IDSchede", id_idscheda_arc, id_idscheda)
+                        For Each vecchio As String In NuoviBot.Keys
+                            CopiaRigheArc("Tab_Con_AN", "ID", "IDTabBot", vecchio, NuoviBot(vecchio), NuoviBot)
+                            CopiaRigheArc("Tab_Con_RP", "ID", "IDTabBot", vecchio, NuoviBot(vecchio), NuoviDes)
+                        Next
+                    End If
+                Else
+                    id_idscheda = .DefaultView.Item(0)("IDSchede")
+                End If
+                SchedeBS.Filter = ""
+            End With
+        Catch ex As Exception
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Copia sotto AddNode tutte le schede del componente sorgente id_idcompo_arc.
+    ''' </summary>
+    Private Sub AddSchedaMul(AddNode)
+        Dim CmdArc As New OleDbCommand("select * from Schede where IDComponente = ?", CopyConn)
+        CmdArc.Parameters.AddWithValue("@IDComponente", id_idcompo_arc)
+        Dim RdrArc As OleDbDataReader = CmdArc.ExecuteReader
+        With RdrArc
+            While .Read
+                id_idscheda_arc = .Item("IDSchede")
+                descrizione_sche_arc = "" & .Item("descrizione")
+                usocorretto_sche_arc = "" & .Item("usocorretto")
+                immagine_sche_arc = "" & .Item("immagine")
+                If AddScheda(Replace(.Item("nomeschede").ToString, "'", "''")) Then
+                    AddNode.Nodes.Add(id_idscheda & " IDSche", .Item("nomeschede").ToString, 5, 5).Tag = "Schede"
+                End If
+            End While
+            .Close()
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Copia le descrizioni (Des_componenti) del componente sorgente idArc nel componente idNew;
+    ''' NuoviDes ricorda la nuova chiave di ogni requisito per i legami dei controlli.
+    ''' </summary>
+    Private Sub AddDesCompo(ByVal idArc, ByVal idNew)
+        NuoviDes = CopiaRigheArc("Des_componenti", "PrimaryKey", "IDComponente", CStr(idArc), CStr(idNew))
+    End Sub
+
+    Private NuoviDes As New Dictionary(Of String, Object)
+
+    ''' <summary>
+    ''' Copia da CopyConn in aconn le righe di tabella con campo = idArc, dando loro campo = idNew;
+    ''' la chiave la assegna il database. Rende, per ogni riga, chiave sorgente -> chiave nuova.
+    ''' Per i legami, KeyID passa per NuoviKeyID; un legame a una riga non copiata si perde.
+    ''' </summary>
+    Private Function CopiaRigheArc(ByVal tabella As String, ByVal chiave As String, ByVal campo As String, ByVal idArc As Object, ByVal idNew As Object, Optional ByVal NuoviKeyID As Dictionary(Of String, Object) = Nothing) As Dictionary(Of String, Object)
+        Dim NuoveChiavi As New Dictionary(Of String, Object)
+        Dim CmdArc As New OleDbCommand("select * from " & tabella & " where " & campo & " = ?", CopyConn)
+        CmdArc.Parameters.AddWithValue("@" & campo, idArc)
+        Dim RdrArc As OleDbDataReader = CmdArc.ExecuteReader
+        Dim TabDA As New OleDbDataAdapter("select * from " & tabella & " where " & campo & " = ?", aconn)
+        TabDA.SelectCommand.Parameters.AddWithValue("@" & campo, idNew)
+        Dim TabCB As New OleDbCommandBuilder(TabDA)
+        Dim TabTable As New DataTable
+        TabDA.Fill(TabTable)
+        While RdrArc.Read
+            If NuoviKeyID IsNot Nothing AndAlso Not NuoviKeyID.ContainsKey(RdrArc("KeyID").ToString) Then Continue While
+            Dim row As DataRow = TabTable.Rows.Add()
+            For Each col As DataColumn In TabTable.Columns
+                If col.ColumnName <> chiave Then row(col) = RdrArc(col.ColumnName)
+            Next
+            row(campo) = idNew
+            If NuoviKeyID IsNot Nothing Then row("KeyID") = NuoviKeyID(RdrArc("KeyID").ToString)
+            TabDA.Update(TabTable)
+            TabDA.Fill(TabTable)
+            NuoveChiavi(RdrArc(chiave).ToString) = TabTable.Compute("MAX(" & chiave & ")", "")
+        End While
+        RdrArc.Close()
+        Return NuoveChiavi
+    End Function
+
+    ''' <summary>
     ''' Returns the field from the last row read, or "" when no row matches. Concatenating with ""
     ''' turns DBNull into "".
     ''' </summary>

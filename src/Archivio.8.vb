@@ -277,7 +277,7 @@ Partial Public Class Archivio
         AggiornaDataBase()
     End Sub
 
-    Private Sub BTNReq_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTNReq_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNReq.Click
         Dim frmReq As New frmCLRequisiti
         ' The requirements dialog uses the archive connection only while it is open. ShowDialog
         ' blocks, so the connection is switched back to pconn after it closes.
@@ -286,7 +286,7 @@ Partial Public Class Archivio
         frmReq.WindowState = FormWindowState.Normal
         MyConn = pconn
     End Sub
-    Private Sub TSPAddSub_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSPAddSub_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPAddSub.Click
         ' The flag tells InserisciNuovoElementoTVArchivio what kind of entry to add. It is reset
         ' right after so later calls are not affected.
         fl_addsub = True
@@ -294,7 +294,7 @@ Partial Public Class Archivio
         fl_addsub = False
     End Sub
 
-    Private Sub TSPAddCompo_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSPAddCompo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPAddCompo.Click
         If GbNodeArc Is Nothing Then
             MsgBox("Non è stato selezionato alcun Sub Sistema", MsgBoxStyle.Critical)
             Exit Sub
@@ -307,7 +307,7 @@ Partial Public Class Archivio
             MsgBox("Non è stato selezionato alcun Sub Sistema", MsgBoxStyle.Critical)
         End If
     End Sub
-    Private Sub TSPAddScheda_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSPAddScheda_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPAddScheda.Click
         If GbNodeArc Is Nothing Then
             MsgBox("Non è stato selezionato alcun Componente", MsgBoxStyle.Critical)
             Exit Sub
@@ -321,11 +321,11 @@ Partial Public Class Archivio
         End If
     End Sub
 
-    Private Sub TSPToProg_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSPToProg_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPToProg.Click
         InserisciMultiplo()
     End Sub
 
-    Private Sub TSPDel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSPDel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPDel.Click
         ' In checkbox mode all checked entries are deleted; otherwise only the selected one.
         If TVArchivio.CheckBoxes = True Then
             EliminaMultiplo()
@@ -335,6 +335,52 @@ Partial Public Class Archivio
         TSPCompoEsci_Click(TSPCompoEsci, New System.EventArgs)
         Application.DoEvents()
 
+    End Sub
+
+    ''' <summary>
+    ''' Elimina l'elemento GbNodeArc con tutto il suo contenuto: per un subsistema o un componente
+    ''' chiede conferma una volta, per una scheda la chiede RemoveScheda. I componenti perdono le
+    ''' descrizioni, le schede le voci e i legami. Il nodo sparisce solo se qualcosa è stato tolto.
+    ''' </summary>
+    Private Sub EliminaClick()
+        Dim myid As Integer = Val(GbNodeArc.Name)
+        fl_delpro = False
+        Select Case GbNodeArc.Tag
+            Case "Subsistemi", "Componenti"
+                Dim r As Integer = MsgBox("ATTENZIONE!                    " & Chr(13) & Chr(10) & "Vuoi eliminare con tutto il suo contenuto:" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & GbNodeArc.Text & "?" & Chr(13) & Chr(10) & Chr(13) & Chr(10), MsgBoxStyle.Critical + vbYesNo)
+                If r <> vbYes Then Exit Sub
+                Dim mycampo As String = "IDComponente"
+                If GbNodeArc.Tag = "Subsistemi" Then mycampo = "IDSubsistema"
+                For Each Mybrow As DataRow In CompoTable.Select(mycampo & " = '" & myid & "'")
+                    RemoveCompoDaDescomponenti(Mybrow("IDComponente"))
+                    RemoveScheda("IDComponente", Mybrow("IDComponente"))
+                    Mybrow.Delete()
+                Next
+                For Each Mybrow As DataRow In SubsisTable.Select(mycampo & " = '" & myid & "'")
+                    Mybrow.Delete()
+                Next
+                fl_delpro = True
+            Case "Schede"
+                RemoveScheda("IDSchede", myid)
+        End Select
+        If fl_delpro Then
+            GbNodeArc.Remove()
+            AggiornaDataBase()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Elimina gli elementi spuntati. Un nodo il cui padre è spuntato se ne va con il padre, per
+    ''' cui si elimina solo il primo nodo spuntato di ogni ramo (la radice non conta).
+    ''' </summary>
+    Private Sub EliminaMultiplo()
+        Dim ListNode As New List(Of TreeNode)
+        CountCheckNodes(TVArchivio, ListNode)
+        For Each GbNodeArc In ListNode
+            If GbNodeArc.Parent IsNot Nothing AndAlso (Not GbNodeArc.Parent.Checked Or GbNodeArc.Parent.Tag = "Archivio") Then
+                EliminaClick()
+            End If
+        Next
     End Sub
 
     ''' <summary>
@@ -669,5 +715,79 @@ Partial Public Class Archivio
                 End If
         End Select
 
+    End Sub
+
+    ''' <summary>
+    ''' Elimina le voci spuntate di TVCompoA o, se nessuna è spuntata, quella cliccata. Ogni voce
+    ''' chiede conferma; una voce di scheda porta via anche i suoi legami in Tab_Con_RP e
+    ''' Tab_Con_AN. Le righe lasciano il database al prossimo AggiornaDataBase.
+    ''' </summary>
+    Private Sub TSPCompoDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSPCompoDel.Click
+        Dim MyListCheckNode As New List(Of TreeNode)
+        CountCheckNodes(TVCompoA, MyListCheckNode)
+        If MyListCheckNode.Count = 0 And Not NodeBotClick Is Nothing Then MyListCheckNode.Add(NodeBotClick)
+        For Each mynode As TreeNode In MyListCheckNode
+            NodeBotClick = mynode
+            Dim myBot As Integer = Val(NodeBotClick.Name)
+            Select Case NodeBotClick.Tag
+                Case "CTitoli", "STitoli"
+                    Dim risposta As Integer = MsgBox("ATTENZIONE!                    " & vbCrLf _
+                                      & "Vuoi eliminare l'elemento:" & vbCrLf & vbCrLf & _
+                                      NodeBotClick.Parent.Text.ToString() & ": " & vbCrLf & _
+                                      NodeBotClick.Text.ToString() & "?" & vbCrLf & vbCrLf, vbCritical + vbYesNo)
+                    If risposta = vbYes Then
+                        If NodeBotClick.Tag = "CTitoli" Then
+                            CompoDesBS.Filter = "PrimaryKey = " & myBot
+                            CompoDesBS.RemoveCurrent()
+                        Else
+                            RemovedaTabCon_ANRP("select * from Tab_Con_RP where IDTabBot = ?", myBot)
+                            RemovedaTabCon_ANRP("select * from Tab_Con_AN where IDTabBot = ?", myBot)
+                            TabBottoniBS.Filter = "IDTabBot = " & myBot
+                            TabBottoniBS.RemoveCurrent()
+                        End If
+                        NodeBotClick.Remove()
+                    End If
+            End Select
+        Next
+        TVCompoA.SelectedNode = Nothing
+        TSPCompoDel.Enabled = False
+    End Sub
+
+    Private Sub TSPCompoImm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSPCompoImm.Click
+        Dim Newsfrm As New frmImmagine
+        ' L'immagine è quella della scheda aperta, nell'archivio.
+        GbImmNode = GbNodeArc
+        MyConn = aconn
+        Newsfrm.ShowDialog()
+        MyConn = pconn
+    End Sub
+
+    Private Sub TSPCompoEsp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSPCompoEsp.Click
+        TVCompoA.ExpandAll()
+    End Sub
+
+    Private Sub TSPCompoComprimi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSPCompoComprimi.Click
+        TVCompoA.CollapseAll()
+    End Sub
+
+    Private Sub TSPCompoCheck_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSPCompoCheck.Click
+        With TVCompoA
+            Select Case .CheckBoxes
+                Case "True"
+                    .CheckBoxes = False
+                Case "False"
+                    .CheckBoxes = True
+            End Select
+            If .Nodes.Count Then .Nodes(0).Expand()
+        End With
+    End Sub
+
+    Private Sub TSPCompoEsci_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSPCompoEsci.Click
+        With SplitContOpera
+            ' Svuota e chiude il pannello delle proprietà, poi salva.
+            .Panel2.Controls.Clear()
+            .Panel2Collapsed = True
+            AggiornaDataBase()
+        End With
     End Sub
 End Class

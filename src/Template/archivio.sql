@@ -2,6 +2,8 @@
 -- The working tables of the project template other than Fabbricati, with the same columns
 -- (rows are copied both ways), and the archive version read by ControllaVersioneArchivio().
 -- Types: see default.sql.
+-- Column names the code sorts a BindingSource on keep the code's case (idinserimento,
+-- Titolo): Mono's BindingSource.Sort finds columns case-sensitively.
 
 CREATE TABLE Versione (Versione TEXT);
 INSERT INTO Versione VALUES ('2024');
@@ -12,7 +14,7 @@ CREATE TABLE Subsistemi (
   nomesubsistema TEXT COLLATE NOCASE,
   descrizione    TEXT,
   Vuoto          INTEGER DEFAULT 0,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -23,7 +25,7 @@ CREATE TABLE Componenti (
   nomecomponente TEXT COLLATE NOCASE,
   IDModello      INTEGER,
   descrizione    TEXT,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -35,7 +37,7 @@ CREATE TABLE Schede (
   descrizione    TEXT,
   usocorretto    TEXT,
   immagine       TEXT,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -46,7 +48,7 @@ CREATE TABLE Des_componenti (
   IDComponente   TEXT COLLATE NOCASE,
   IDFabbricato   INTEGER,
   bottone        TEXT COLLATE NOCASE,
-  titolo         TEXT COLLATE NOCASE,
+  Titolo         TEXT COLLATE NOCASE,
   descrizione    TEXT,
   luogo          TEXT,
   repertorio     TEXT,

@@ -3,6 +3,8 @@
 -- Types: TEXT for Access text and memo, BOOLEAN ... DEFAULT 0 for Yes/No (stored 0/1),
 -- INTEGER PRIMARY KEY AUTOINCREMENT for AutoNumber keys, DATETIME for dates, NOCASE on text
 -- that is compared or sorted (Access compares text without case).
+-- Column names the code sorts a BindingSource on keep the code's case (idinserimento,
+-- Titolo): Mono's BindingSource.Sort finds columns case-sensitively.
 
 -- ===== working tables (as in archivio.sql) =====
 CREATE TABLE Subsistemi (
@@ -11,7 +13,7 @@ CREATE TABLE Subsistemi (
   nomesubsistema TEXT COLLATE NOCASE,
   descrizione    TEXT,
   Vuoto          INTEGER DEFAULT 0,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -22,7 +24,7 @@ CREATE TABLE Componenti (
   nomecomponente TEXT COLLATE NOCASE,
   IDModello      INTEGER,
   descrizione    TEXT,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -34,7 +36,7 @@ CREATE TABLE Schede (
   descrizione    TEXT,
   usocorretto    TEXT,
   immagine       TEXT,
-  IDInserimento  INTEGER,
+  idinserimento  INTEGER,
   Codice         TEXT COLLATE NOCASE,
   fl_st          BOOLEAN NOT NULL ON CONFLICT REPLACE DEFAULT 0);
 
@@ -45,7 +47,7 @@ CREATE TABLE Des_componenti (
   IDComponente   TEXT COLLATE NOCASE,
   IDFabbricato   INTEGER,
   bottone        TEXT COLLATE NOCASE,
-  titolo         TEXT COLLATE NOCASE,
+  Titolo         TEXT COLLATE NOCASE,
   descrizione    TEXT,
   luogo          TEXT,
   repertorio     TEXT,
