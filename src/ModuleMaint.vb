@@ -120,10 +120,12 @@ Module ModuleMaint
 
     ''' <summary>
     ''' Aggiunge in Tab_Con_RP o Tab_Con_AN, sul database CopyConn, il legame tra un controllo
-    ''' (IDTabBot) e un requisito o un'anomalia (KeyID).
+    ''' (IDTabBot) e un requisito o un'anomalia (KeyID). Solo i requisiti hanno fl_stampa.
     ''' </summary>
     Public Sub AddInTargetTabANRP(ByVal idTabBot As Double, ByVal tabella As String, ByVal keyId As Double, ByVal flStampa As Boolean)
-        Dim cmd As New OleDbCommand("INSERT INTO " & tabella & " ([IDTabBot], [KeyID], [fl_stampa]) VALUES (?, ?, ?)", CopyConn)
+        Dim sql As String = "INSERT INTO " & tabella & " ([IDTabBot], [KeyID]) VALUES (?, ?)"
+        If tabella = "Tab_Con_RP" Then sql = "INSERT INTO Tab_Con_RP ([IDTabBot], [KeyID], [fl_stampa]) VALUES (?, ?, ?)"
+        Dim cmd As New OleDbCommand(sql, CopyConn)
         cmd.Parameters.AddWithValue("@idtabbot", idTabBot)
         cmd.Parameters.AddWithValue("@keyid", keyId)
         cmd.Parameters.AddWithValue("@fl_stampa", flStampa)
