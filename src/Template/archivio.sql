@@ -2,8 +2,6 @@
 -- The working tables of the project template other than Fabbricati, with the same columns
 -- (rows are copied both ways), and the archive version read by ControllaVersioneArchivio().
 -- Types: see default.sql.
--- Column names the code sorts a BindingSource on keep the code's case (idinserimento,
--- Titolo): Mono's BindingSource.Sort finds columns case-sensitively.
 
 CREATE TABLE Versione (Versione TEXT);
 INSERT INTO Versione VALUES ('2024');

@@ -3,8 +3,8 @@
 -- Types: TEXT for Access text and memo, BOOLEAN ... DEFAULT 0 for Yes/No (stored 0/1),
 -- INTEGER PRIMARY KEY AUTOINCREMENT for AutoNumber keys, DATETIME for dates, NOCASE on text
 -- that is compared or sorted (Access compares text without case).
--- Column names the code sorts a BindingSource on keep the code's case (idinserimento,
--- Titolo): Mono's BindingSource.Sort finds columns case-sensitively.
+-- idinserimento and Titolo are spelt as the code sorts by them (BindingSource.Sort): Mono
+-- matches a sort column with its case.
 
 -- ===== working tables (as in archivio.sql) =====
 CREATE TABLE Subsistemi (
