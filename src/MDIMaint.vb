@@ -10,7 +10,6 @@ Public Class MDIMaint
         Inizializza()
         ' ----- I comandi dei pezzi non ancora nel programma restano spenti
         MenuImporta.Enabled = False
-        MenuArchivio.Enabled = False
         MenuStampe.Enabled = False
         AbilitaProgetto(False)
     End Sub
@@ -92,6 +91,13 @@ Public Class MDIMaint
         Dim generale As New frmGenerale
         generale.MdiParent = Me
         generale.Show()
+    End Sub
+
+    Private Sub MenuArchivio_Click(sender As Object, e As EventArgs) Handles MenuArchivio.Click
+        Dim archivio As New Archivio
+        archivio.MdiParent = Me
+        m_ChildFormNumber += 1
+        archivio.Show()
     End Sub
 
     Private Sub MenuInformazioni_Click(sender As Object, e As EventArgs) Handles MenuInformazioni.Click
