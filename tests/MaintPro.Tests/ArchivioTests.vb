@@ -34,8 +34,8 @@ Public Class ArchivioTests
         aconn = conn
     End Sub
 
-    Private Sub Esegui(ByVal sql As String)
-        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Archivio)
+    Private Sub Esegui(ByVal sql As String, Optional ByVal file As String = Nothing)
+        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & If(file, Archivio))
             conn.Open()
             Using cmd = conn.CreateCommand()
                 cmd.CommandText = sql
@@ -95,6 +95,30 @@ Public Class ArchivioTests
         Application.DoEvents()
         arc.Close()
     End Sub
+
+    ''' <summary>
+    ''' Esegue l'azione; la finestra di tipo T che compare riceve il lavoro e viene chiusa.
+    ''' Restituisce se la finestra è comparsa.
+    ''' </summary>
+    Private Function Finestra(Of T As Form)(ByVal azione As Action, ByVal lavoro As Action(Of T)) As Boolean
+        Dim vista As Boolean = False
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                   If f Is Nothing Then Exit Sub
+                                   timer.Stop()
+                                   vista = True
+                                   lavoro(f)
+                                   f.Close()
+                               End Sub
+        timer.Start()
+        Try
+            azione()
+        Finally
+            timer.Dispose()
+        End Try
+        Return vista
+    End Function
 
     ''' <summary>Apre l'archivio con la scheda Pilastro aperta nel pannello.</summary>
     Private Function ApriScheda() As MaintPro.Archivio
@@ -462,6 +486,107 @@ Public Class ArchivioTests
         Assert.Empty(Principale().MdiChildren.OfType(Of MaintPro.Archivio)())
         Assert.Equal("Non forare né tagliare", Valore(Archivio, "select usocorretto from Schede where IDSchede = 1"))
     End Sub
+
+    <Fact>
+    Public Sub CopiaNelProgettoGliElementiSpuntatiSottoLOperaScelta()
+        ArchivioDiProva()
+        ' un progetto che ha già un ramo, così le chiavi nuove non sono quelle dell'archivio
+        Dim progetto = IO.Path.Combine(IO.Path.GetTempPath(), "progetto-" & Guid.NewGuid().ToString("N") & ".mnp")
+        IO.File.Copy(AppPath.Replace("\", "/") & "Template/default.set", progetto)
+        Esegui("INSERT INTO Fabbricati (IDFabbricato, IDOpera) VALUES (1,'Scuola');" &
+               "INSERT INTO Subsistemi (IDFabbricato, nomesubsistema, Vuoto, idinserimento) VALUES (1,'Esistente',0,1);" &
+               "INSERT INTO Componenti (IDFabbricato, IDSubsistema, nomecomponente, IDModello, idinserimento) VALUES (1,1,'Vecchio',8,1);" &
+               "INSERT INTO Schede (IDFabbricato, IDComponente, nomeschede, idinserimento) VALUES (1,1,'Vecchia',1);" &
+               "INSERT INTO Des_componenti (IDComponente, bottone, Titolo) VALUES ('1','bot4','Vecchio'),('1','bot2','Vecchio');" &
+               "INSERT INTO Tab_Bottoni (IDSchede, IDBottoni, Titolo) VALUES (1,'B_anom','Vecchia'),(1,'B_cont','Vecchio');", progetto)
+        Principale().ApriProgetto(progetto)
+        Dim indice = MaintPro.My.MyProject.Forms.Indice
+        Clic(Nodo(indice.TVIndice, "Scuola"))
+
+        Dim arc = Apri()
+        arc.TSPCheck.PerformClick()
+        Nodo(arc.TVArchivio, "Strutture").Checked = True
+        Dim testi = Messaggi(Sub() arc.TSPToProg.PerformClick())
+        Assert.Empty(testi)
+
+        Assert.Equal("Pilastro", Nodo(indice.TVIndice, "Scuola").Nodes(1).Nodes(0).Nodes(0).Text)
+        Assert.Equal("2/1/Parti portanti", Valore(progetto, "select IDSubsistema || '/' || IDFabbricato || '/' || descrizione from Subsistemi where nomesubsistema = 'Strutture'"))
+        Assert.Equal("2/2/8/In c.a.", Valore(progetto, "select IDComponente || '/' || IDSubsistema || '/' || IDModello || '/' || descrizione from Componenti where nomecomponente = 'Pilastri'"))
+        Assert.Equal("2/2/Non forare", Valore(progetto, "select IDSchede || '/' || IDComponente || '/' || usocorretto from Schede where nomeschede = 'Pilastro'"))
+        Assert.Equal("bot2/Piano terra;bot4/Resistenza", Valore(progetto, "select group_concat(x, ';') from (select bottone || '/' || Titolo as x from Des_componenti where IDComponente = '2' order by bottone)"))
+        Assert.Equal("B_anom/Fessure;B_cont/Verifica;B_isdi/Fine Vita", Valore(progetto, "select group_concat(x, ';') from (select IDBottoni || '/' || Titolo as x from Tab_Bottoni where IDSchede = 2 order by IDBottoni)"))
+        ' i legami puntano alle righe nuove del progetto
+        Assert.Equal("Verifica-Resistenza", Valore(progetto, "select b.Titolo || '-' || d.Titolo from Tab_Con_RP l join Tab_Bottoni b on b.IDTabBot = l.IDTabBot join Des_componenti d on d.PrimaryKey = l.KeyID"))
+        Assert.Equal("Verifica-Fessure", Valore(progetto, "select b.Titolo || '-' || a.Titolo from Tab_Con_AN l join Tab_Bottoni b on b.IDTabBot = l.IDTabBot join Tab_Bottoni a on a.IDTabBot = l.KeyID"))
+        Chiudi(arc)
+        Principale().ChiudiProgetto()
+    End Sub
+
+    <Fact>
+    Public Sub CercaUnTestoNellAlbero()
+        ArchivioDiProva()
+        Dim arc = Apri()
+        arc.TSPCerca.PerformClick()
+        Dim cerca = Principale().MdiChildren.OfType(Of frmCercaTesto)().Single()
+        Assert.Equal("Cerca testo in Archivio", cerca.Text)
+        Assert.Same(arc, cerca.Fchiamante)
+        cerca.TBCerca.Text = "pilastro"
+        cerca.BTNTrova.PerformClick()
+        Assert.Equal("Pilastro", arc.TVArchivio.SelectedNode.Text)
+        Assert.Same(arc.TVArchivio.SelectedNode, GbNodeArc)
+        cerca.Close()
+        Chiudi(arc)
+    End Sub
+
+    <Fact>
+    Public Sub LImmagineDellaSchedaStaNellArchivio()
+        ArchivioDiProva()
+        Dim png = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".png")
+        Using bmp As New Drawing.Bitmap(4, 3)
+            bmp.Save(png, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Dim arc = ApriScheda()
+        Dim suArchivio As Boolean
+        Dim vista = Finestra(Of frmImmagine)(Sub() arc.TSPCompoImm.PerformClick(),
+                                             Sub(f)
+                                                 suArchivio = MyConn Is aconn
+                                                 f.CaricaFile(png)
+                                             End Sub)
+        Assert.True(vista)
+        Assert.True(suArchivio)
+        Assert.Same(pconn, MyConn)
+        Assert.Equal(CLng(New IO.FileInfo(png).Length), Valore(Archivio, "select length(immagine) from Schede where IDSchede = 1"))
+        Chiudi(arc)
+    End Sub
+
+    <Fact>
+    Public Sub LeTabelleDiSupportoSonoQuelleDellArchivio()
+        ArchivioDiProva()
+        Dim arc = ApriScheda()
+        Clic(Nodo(arc.TVCompoA, "Verifica"))
+        Dim letti As New List(Of String)
+        Assert.True(Finestra(Of frmDitte)(Sub() arc.BTN5Ditte.PerformClick(), Sub(f) letti.Add(Rinomina(f.DGVDitte))))
+        Assert.True(Finestra(Of frmControlli)(Sub() arc.BTN5An.PerformClick(), Sub(f) letti.Add(Rinomina(f.DGVControlli))))
+        DoppioClic(Nodo(arc.TVArchivio, "Pilastri"))
+        Clic(Nodo(arc.TVCompoA, "Resistenza"))
+        Assert.True(Finestra(Of frmCLRequisiti)(Sub() arc.BTNReq.PerformClick(), Sub(f) letti.Add(Rinomina(f.DGVRequisiti))))
+        Assert.Equal({"True Impresa edile", "True Controllo a vista", "True Non definita"}, letti)
+        Assert.Same(pconn, MyConn)
+        Assert.Equal("Impresa edile (archivio)", Valore(Archivio, "select Descrizione from Tab_Ditte where ID = 1"))
+        Assert.Equal("Controllo a vista (archivio)", Valore(Archivio, "select Descrizione from Tab_Controllo where ID = 1"))
+        Assert.Equal("Non definita (archivio)", Valore(Archivio, "select Descrizione from Tab_CL_Requisiti where ID_Req = 1"))
+        Chiudi(arc)
+    End Sub
+
+    ''' <summary>
+    ''' Dice se la finestra lavora sull'archivio e che descrizione ha la prima riga, poi la cambia.
+    ''' </summary>
+    Private Function Rinomina(ByVal griglia As DataGridView) As String
+        Dim cella = griglia.Rows(0).Cells("Descrizione")
+        Dim letto As String = (MyConn Is aconn) & " " & cella.Value
+        cella.Value = cella.Value & " (archivio)"
+        Return letto
+    End Function
 
     ' ----- Le regole
 
