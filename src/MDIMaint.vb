@@ -8,8 +8,6 @@ Public Class MDIMaint
     Private Sub MDIMaint_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' ----- Percorsi e chiave di protezione, letti una volta all'avvio
         Inizializza()
-        ' ----- I comandi dei pezzi non ancora nel programma restano spenti
-        MenuArchivio.Enabled = False
         AbilitaProgetto(False)
     End Sub
 
@@ -79,6 +77,9 @@ Public Class MDIMaint
         Opera_Stampa = IO.Path.GetFileNameWithoutExtension(file)
         Me.Text = "MaintPro - " & file
         AbilitaProgetto(True)
+        ' l'indice del progetto (Archivio lavora sulla sua istanza predefinita)
+        Indice.MdiParent = Me
+        Indice.Show()
         Return True
     End Function
 
@@ -123,6 +124,13 @@ Public Class MDIMaint
         Dim stampe As New frmStampe
         stampe.MdiParent = Me
         stampe.Show()
+    End Sub
+
+    Private Sub MenuArchivio_Click(sender As Object, e As EventArgs) Handles MenuArchivio.Click
+        Dim archivio As New Archivio
+        archivio.MdiParent = Me
+        m_ChildFormNumber += 1
+        archivio.Show()
     End Sub
 
     Private Sub MenuInformazioni_Click(sender As Object, e As EventArgs) Handles MenuInformazioni.Click

@@ -52,6 +52,9 @@ Module ModuleMaint
         WindowsPath = Environment.GetFolderPath(Environment.SpecialFolder.Windows)
         ConnIndice = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source="
         Leggi_Chiave(versione, Key_Bit, supervisore, Key_Stampe, Key_Trial)
+        ' ----- L'archivio resta aperto per tutta la sessione
+        aconn = New OleDbConnection(ConnIndice & AppPath & "Template/archivio.arc")
+        aconn.Open()
     End Sub
 
     ''' <summary>
@@ -117,10 +120,12 @@ Module ModuleMaint
 
     ''' <summary>
     ''' Aggiunge in Tab_Con_RP o Tab_Con_AN, sul database CopyConn, il legame tra un controllo
-    ''' (IDTabBot) e un requisito o un'anomalia (KeyID).
+    ''' (IDTabBot) e un requisito o un'anomalia (KeyID). Solo i requisiti hanno fl_stampa.
     ''' </summary>
     Public Sub AddInTargetTabANRP(ByVal idTabBot As Double, ByVal tabella As String, ByVal keyId As Double, ByVal flStampa As Boolean)
-        Dim cmd As New OleDbCommand("INSERT INTO " & tabella & " ([IDTabBot], [KeyID], [fl_stampa]) VALUES (?, ?, ?)", CopyConn)
+        Dim sql As String = "INSERT INTO " & tabella & " ([IDTabBot], [KeyID]) VALUES (?, ?)"
+        If tabella = "Tab_Con_RP" Then sql = "INSERT INTO Tab_Con_RP ([IDTabBot], [KeyID], [fl_stampa]) VALUES (?, ?, ?)"
+        Dim cmd As New OleDbCommand(sql, CopyConn)
         cmd.Parameters.AddWithValue("@idtabbot", idTabBot)
         cmd.Parameters.AddWithValue("@keyid", keyId)
         cmd.Parameters.AddWithValue("@fl_stampa", flStampa)
@@ -143,6 +148,19 @@ Module ModuleMaint
 
     Public Function MyRight(ByVal s As Object, ByVal n As Integer) As String
         Return Right(s & "", n)
+    End Function
+
+    ' ----- Archivio
+
+    ''' <summary>Versione dell'archivio aperto su aconn, letta dalla tabella Versione.</summary>
+    Public Function ControllaVersioneArchivio() As String
+        ControllaVersioneArchivio = ""
+        Dim cmd As New OleDbCommand("select * from Versione", aconn)
+        Dim dr As OleDbDataReader = cmd.ExecuteReader
+        While dr.Read
+            ControllaVersioneArchivio = dr("Versione").ToString
+        End While
+        dr.Close()
     End Function
 
     ' ----- Scelta di un file (ClassCerca, frmCerca)

@@ -36,7 +36,9 @@ Namespace Global.System.Data.OleDb
 
         Public Function ExecuteScalar() As Object
             Using cmd = ToSqlite()
-                Return DaSqlite(cmd.ExecuteScalar())
+                Dim valore As Object = cmd.ExecuteScalar()
+                If TypeOf valore Is String Then Return Replace(valore, NulSalvato, vbNullChar)
+                Return valore
             End Using
         End Function
 
@@ -48,13 +50,15 @@ Namespace Global.System.Data.OleDb
         ''' AutoIncrement or AllowDBNull False is set on the columns.
         ''' </summary>
         Friend Function Fill(ByVal table As DataTable) As Integer
+            Dim prima As Integer = table.Rows.Count
             Using cmd = ToSqlite(), adapter As New SqliteDataAdapter(cmd)
                 Dim n As Integer = adapter.Fill(table)
-                For Each row As DataRow In table.Rows
+                For r As Integer = prima To table.Rows.Count - 1
                     For Each col As DataColumn In table.Columns
-                        If TypeOf row(col) Is String AndAlso CStr(row(col)).Contains(Nul) Then
-                            row(col) = DaSqlite(row(col))
-                            row.AcceptChanges()
+                        Dim valore = table.Rows(r)(col)
+                        If TypeOf valore Is String AndAlso CStr(valore).Contains(NulSalvato) Then
+                            table.Rows(r)(col) = Replace(valore, NulSalvato, vbNullChar)
+                            table.Rows(r).AcceptChanges()
                         End If
                     Next
                 Next
@@ -62,20 +66,12 @@ Namespace Global.System.Data.OleDb
             End Using
         End Function
 
-        ' Mono.Data.Sqlite reads a text only up to its first NUL character, and a card picture kept
-        ' as text has many: text goes to SQLite with each NUL as the private-use character Nul, and
-        ' comes back with NUL again.
-        Private Shared ReadOnly Nul As String = ChrW(&HF000)
-
-        Friend Shared Function VersoSqlite(ByVal value As Object) As Object
-            If TypeOf value Is String Then Return CStr(value).Replace(ChrW(0), Nul)
-            Return value
-        End Function
-
-        Friend Shared Function DaSqlite(ByVal value As Object) As Object
-            If TypeOf value Is String Then Return CStr(value).Replace(Nul, ChrW(0))
-            Return value
-        End Function
+        ''' <summary>
+        ''' Mono.Data.Sqlite reads text only up to its first NUL character, while Access text (a
+        ''' card image kept as one character per byte) may hold NULs: they are stored as this
+        ''' private-use character and given back as NUL.
+        ''' </summary>
+        Friend Const NulSalvato As Char = ChrW(&HE000)
 
         ''' <summary>
         ''' The SQLite command: the SQL in SQLite's dialect, its n-th "?" bound to the n-th value
@@ -85,7 +81,9 @@ Namespace Global.System.Data.OleDb
             Dim count As Integer
             Dim cmd As New SqliteCommand(JetToSqlite(CommandText, count), Connection.Sqlite)
             For i As Integer = 0 To Math.Min(count, Parameters.Values.Count) - 1
-                cmd.Parameters.AddWithValue("@p" & (i + 1), VersoSqlite(Parameters.Values(i)))
+                Dim valore As Object = Parameters.Values(i)
+                If TypeOf valore Is String Then valore = Replace(valore, vbNullChar, NulSalvato)
+                cmd.Parameters.AddWithValue("@p" & (i + 1), valore)
             Next
             Return cmd
         End Function

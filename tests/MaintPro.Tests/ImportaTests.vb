@@ -102,10 +102,11 @@ Public Class ImportaTests
         Assert.Equal("Solai/bot4/Resistenza/Nessun cedimento/NTC 2018/Di stabilità", Valore(nuovo,
             "select group_concat(c.nomecomponente || '/' || d.bottone || '/' || d.titolo || '/' || d.prestazioni || '/' || d.Normativa || '/' || r.Descrizione, ';') " &
             "from Des_componenti d join Componenti c on c.IDComponente = d.IDComponente join Tab_CL_Requisiti r on r.ID_Req = d.classe_req"))
-        ' anomalie, controlli e interventi; la ditta è la prima riga del tipo, la cadenza in parole
+        ' anomalie, controlli e interventi (il Fine Vita lo aggiunge l'Indice che si apre); la ditta è la
+        ' prima riga del tipo, la cadenza in parole
         Assert.Equal("Travetti/B_anom/Fessurazioni/0//;Travetti/B_cont/Fessure/0/Muratore/12 Mesi;Tubazioni/B_anom/Perdite/0//;Tubazioni/B_cont/Tenuta/1/Idraulico/1 Anni;Tubazioni/B_inma/Giunti nuovi/0/Idraulico/5 A guasto", Valore(nuovo,
             "select group_concat(x, ';') from (select k.nomeschede || '/' || b.IDBottoni || '/' || b.Titolo || '/' || b.Utente || '/' || ifnull(d.Descrizione, '') || '/' || ifnull(b.Periodicita || ' ' || b.Cadenza, '') as x " &
-            "from Tab_Bottoni b join Schede k on k.IDSchede = b.IDSchede left join Tab_Ditte d on d.ID = b.Ditta order by b.IDTabBot)"))
+            "from Tab_Bottoni b join Schede k on k.IDSchede = b.IDSchede left join Tab_Ditte d on d.ID = b.Ditta where b.IDBottoni <> 'B_isdi' order by b.IDTabBot)"))
         Assert.Equal("A vista", Valore(nuovo, "select t.Descrizione from Tab_Bottoni b join Tab_Controllo t on t.ID = b.Procedura where b.Titolo = 'Tenuta'"))
         ' i legami dei controlli con requisiti e anomalie
         Assert.Equal("Fessure-Resistenza", Valore(nuovo, "select group_concat(b.Titolo || '-' || d.titolo) from Tab_Con_RP l join Tab_Bottoni b on b.IDTabBot = l.IDTabBot join Des_componenti d on d.PrimaryKey = l.KeyID"))

@@ -7,13 +7,13 @@ Imports MaintPro
 ''' </summary>
 Public Class StampeTests
 
-    ''' <summary>Un progetto nuovo, riempito con istruzioni SQL sul suo file, e aperto.</summary>
+    ''' <summary>Un progetto nuovo (l'Indice che si apre vi mette l'opera 1), riempito con istruzioni SQL sul suo file.</summary>
     Private Function ProgettoConElementi() As String
         Dim file = NuovoProgettoDiProva()
         Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
             conn.Open()
             Dim sql As New List(Of String) From {
-                "insert into Fabbricati (IDOpera, descrizione, citta, via, prov, datacostru, Topera, Dopera, Studio) values ('Scuola Verdi', 'Edificio scolastico', 'Brescia', 'Via Roma 1', 'BS', '1975-09-01 00:00:00', 'Ampliamento scuola media', 'Nuove aule al piano primo', 'Studio Tecnico Rossi')",
+                "update Fabbricati set IDOpera = 'Scuola Verdi', descrizione = 'Edificio scolastico', citta = 'Brescia', via = 'Via Roma 1', prov = 'BS', datacostru = '1975-09-01 00:00:00', Topera = 'Ampliamento scuola media', Dopera = 'Nuove aule al piano primo', Studio = 'Studio Tecnico Rossi' where IDFabbricato = 1",
                 "insert into Tab_Ditte (ID, Descrizione) values (1, 'Ditta Elettra')",
                 "insert into Tab_Controllo (ID, Descrizione) values (1, 'Controllo a vista')",
                 "insert into Tab_CL_Requisiti (ID_Req, Descrizione) values (2, 'Sicurezza')"}
@@ -208,20 +208,20 @@ Public Class StampeTests
 
     <Fact>
     Public Sub LImmagineDellaSchedaArrivaNelDocumento()
-        ProgettoConElementi()
+        Dim file = ProgettoConElementi()
         Dim bmp As New Drawing.Bitmap(40, 20)
         bmp.SetPixel(3, 3, Drawing.Color.Red)
         Dim png = IO.Path.GetTempFileName()
         bmp.Save(png, Drawing.Imaging.ImageFormat.Png)
-        ' come la scrive frmImmagine: i byte del file letti con FileGet come testo
-        Dim valore As String = Space(FileLen(png))
-        Dim num = FreeFile()
-        FileOpen(num, png, OpenMode.Binary, OpenAccess.Read)
-        FileGet(num, valore)
-        FileClose(num)
-        Dim cmd = Activator.CreateInstance(pconn.GetType().Assembly.GetType("System.Data.OleDb.OleDbCommand"), "update Schede set immagine = ? where IDSchede = 1 or IDSchede = 4", pconn)
-        cmd.Parameters.AddWithValue("@immagine", valore)
-        cmd.ExecuteNonQuery()
+        ' l'immagine di due schede, messa con frmImmagine dall'Indice riaperto sul progetto
+        Principale().ApriProgetto(file)
+        For Each scheda In {"1 IDSche", "4 IDSche"}
+            GbImmNode = MaintPro.My.MyProject.Forms.Indice.TVIndice.Nodes.Find(scheda, True).Single()
+            Using immagine As New frmImmagine
+                immagine.Show()
+                immagine.CaricaFile(png)
+            End Using
+        Next
         Dim stampe = ApriStampe()
 
         Assert.Empty(Stampa(stampe, "Ck_mm", "Ck_ar", "Ck_ar_imm"))
