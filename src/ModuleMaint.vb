@@ -123,12 +123,13 @@ Module ModuleMaint
     ''' (IDTabBot) e un requisito o un'anomalia (KeyID). Solo i requisiti hanno fl_stampa.
     ''' </summary>
     Public Sub AddInTargetTabANRP(ByVal idTabBot As Double, ByVal tabella As String, ByVal keyId As Double, ByVal flStampa As Boolean)
-        Dim sql As String = "INSERT INTO " & tabella & " ([IDTabBot], [KeyID]) VALUES (?, ?)"
-        If tabella = "Tab_Con_RP" Then sql = "INSERT INTO Tab_Con_RP ([IDTabBot], [KeyID], [fl_stampa]) VALUES (?, ?, ?)"
-        Dim cmd As New OleDbCommand(sql, CopyConn)
+        ' solo i legami ai requisiti (Tab_Con_RP) hanno fl_stampa
+        Dim conStampa As Boolean = (tabella = "Tab_Con_RP")
+        Dim cmd As New OleDbCommand("INSERT INTO " & tabella & " ([IDTabBot], [KeyID]" _
+            & If(conStampa, ", [fl_stampa]) VALUES (?, ?, ?)", ") VALUES (?, ?)"), CopyConn)
         cmd.Parameters.AddWithValue("@idtabbot", idTabBot)
         cmd.Parameters.AddWithValue("@keyid", keyId)
-        cmd.Parameters.AddWithValue("@fl_stampa", flStampa)
+        If conStampa Then cmd.Parameters.AddWithValue("@fl_stampa", flStampa)
         cmd.ExecuteNonQuery()
     End Sub
 
@@ -212,5 +213,46 @@ Module ModuleMaint
         If System.IO.File.Exists(NomeFile) Then System.IO.File.Delete(NomeFile)
         Return NomeFile
     End Function
+
+    ''' <summary>
+    ''' Adatta allo schermo le misure fisse delle righe e colonne delle tabelle (TableLayoutPanel)
+    ''' dentro ctrl. .NET lo fa da sé quando adatta la form (AutoScale); Mono riduce le caselle ma
+    ''' non queste misure, e le righe in percentuale restano senza spazio.
+    ''' </summary>
+    Public Sub ScalaTabelle(ByVal ctrl As Control, ByVal fattore As SizeF)
+        For Each figlio As Control In ctrl.Controls
+            If TypeOf figlio Is TableLayoutPanel Then
+                For Each stile As ColumnStyle In CType(figlio, TableLayoutPanel).ColumnStyles
+                    If stile.SizeType = SizeType.Absolute Then stile.Width *= fattore.Width
+                Next
+                For Each stile As RowStyle In CType(figlio, TableLayoutPanel).RowStyles
+                    If stile.SizeType = SizeType.Absolute Then stile.Height *= fattore.Height
+                Next
+            End If
+            ScalaTabelle(figlio, fattore)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Mono toglie un legame (DataBindings.Clear o Remove) dalla lista del controllo ma lo lascia
+    ''' attaccato: il legame tolto continua a scrivere nella sua riga quello che il controllo mostra
+    ''' dopo (il titolo o la cadenza di un'altra voce). Qui, per i controlli dentro ctrl, ogni legame
+    ''' viene spento un attimo prima di essere tolto.
+    ''' </summary>
+    Public Sub SpegniLegamiTolti(ByVal ctrl As Control)
+        For Each figlio As Control In ctrl.Controls
+            AddHandler figlio.DataBindings.CollectionChanging, AddressOf SpegniLegami
+            SpegniLegamiTolti(figlio)
+        Next
+    End Sub
+
+    Private Sub SpegniLegami(ByVal sender As Object, ByVal e As System.ComponentModel.CollectionChangeEventArgs)
+        If e.Action = System.ComponentModel.CollectionChangeAction.Add Then Exit Sub
+        Dim legami As IEnumerable = If(e.Action = System.ComponentModel.CollectionChangeAction.Remove, {e.Element}, sender)
+        For Each legame As Binding In legami
+            legame.DataSourceUpdateMode = DataSourceUpdateMode.Never
+            legame.ControlUpdateMode = ControlUpdateMode.Never
+        Next
+    End Sub
 
 End Module
