@@ -6,7 +6,7 @@
 -- idinserimento and Titolo are spelt as the code sorts by them (BindingSource.Sort): Mono
 -- matches a sort column with its case.
 
--- ===== working tables (as in archivio.sql) =====
+-- ===== working tables (also the archive's: archivio.sql reads this file) =====
 CREATE TABLE Subsistemi (
   IDSubsistema   INTEGER PRIMARY KEY AUTOINCREMENT,
   IDFabbricato   INTEGER,
