@@ -536,12 +536,11 @@ Partial Public Class Archivio
                 MySelected = myDR("descrizione").ToString
             End If
         End While
-        ' Su Mono una BindingSource su un dizionario vuoto non si crea: una voce vuota di chiave 0
-        ' (nessuna ditta o procedura) tiene la lista piena.
-        If myCBitem.Count = 0 Then myCBitem.Add("0", "")
 
+        ' The list is given through DataSource: Mono's BindingSource(list, member) fails on an
+        ' empty dictionary (a lookup table with no rows).
         With MyCombo
-            .DataSource = New BindingSource(myCBitem, Nothing)
+            .DataSource = New BindingSource With {.DataSource = myCBitem}
             .DisplayMember = "Value"
             .ValueMember = "Key"
         End With
