@@ -8,16 +8,13 @@ Public Class MDIMaint
     Private Sub MDIMaint_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' ----- Percorsi e chiave di protezione, letti una volta all'avvio
         Inizializza()
-        ' ----- I comandi dei pezzi non ancora nel programma restano spenti
-        MenuImporta.Enabled = False
-        MenuArchivio.Enabled = False
-        MenuStampe.Enabled = False
         AbilitaProgetto(False)
     End Sub
 
     ''' <summary>Accende i comandi che lavorano sul progetto aperto.</summary>
     Private Sub AbilitaProgetto(ByVal aperto As Boolean)
         MenuGenerale.Enabled = aperto
+        MenuStampe.Enabled = aperto
     End Sub
 
     Private Sub MenuNuovo_Click(sender As Object, e As EventArgs) Handles MenuNuovo.Click
@@ -30,12 +27,23 @@ Public Class MDIMaint
     End Sub
 
     Private Sub MenuApri_Click(sender As Object, e As EventArgs) Handles MenuApri.Click
-        Using dialogo As New OpenFileDialog
-            dialogo.Title = "Apri progetto"
-            dialogo.Filter = "Progetti (*.mnp)|*.mnp"
-            If dialogo.ShowDialog(Me) = DialogResult.OK Then ApriProgetto(dialogo.FileName)
-        End Using
+        Dim file As String = CercaFile("mnp", "Apri progetto")
+        If file <> "" Then ApriProgetto(file)
     End Sub
+
+    Private Sub MenuImporta_Click(sender As Object, e As EventArgs) Handles MenuImporta.Click
+        Dim file As String = CercaFile("mdb", "Importa progetto precedente")
+        If file <> "" Then ImportaProgetto(file)
+    End Sub
+
+    ''' <summary>Fa scegliere un file con ClassCerca; "" se la scelta è annullata.</summary>
+    Private Function CercaFile(ByVal estensione As String, ByVal titolo As String) As String
+        Dim cerca As New ClassCerca
+        cerca.DefaultExt = estensione
+        cerca.DefaultCaption = titolo
+        cerca.Main()
+        Return cerca.MioFile
+    End Function
 
     ''' <summary>Crea il progetto copiando il modello vuoto, poi lo apre.</summary>
     Public Sub NuovoProgetto(ByVal file As String)
@@ -65,7 +73,7 @@ Public Class MDIMaint
         pconn = conn
         MyConn = pconn
         NomeDataBase = file
-        MyPath = IO.Path.GetDirectoryName(IO.Path.GetFullPath(file)) & "\"
+        MyPath = IO.Path.GetDirectoryName(IO.Path.GetFullPath(file)) & IO.Path.DirectorySeparatorChar
         Opera_Stampa = IO.Path.GetFileNameWithoutExtension(file)
         Me.Text = "MaintPro - " & file
         AbilitaProgetto(True)
@@ -73,6 +81,24 @@ Public Class MDIMaint
         Indice.MdiParent = Me
         Indice.Show()
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Importa un progetto precedente: ImportaAltroProgetto scrive accanto al file il progetto
+    ''' nuovo (stesso nome, .mnp) e lo chiude; qui lo si apre come fa Apri.
+    ''' </summary>
+    Public Function ImportaProgetto(ByVal file As String) As Boolean
+        ' Importa usa pconn per il progetto nuovo: quello aperto va chiuso prima
+        ChiudiProgetto()
+        NomeDataBase = file
+        Try
+            ImportaAltroProgetto()
+        Catch ex As Exception
+            ChiudiProgetto()
+            MsgBox("Impossibile importare il progetto " & file & vbCrLf & ex.Message, MsgBoxStyle.Exclamation)
+            Return False
+        End Try
+        Return ApriProgetto(NomeDataBase)
     End Function
 
     ''' <summary>Chiude le finestre del progetto (che salvano alla chiusura) e il database.</summary>
@@ -92,6 +118,19 @@ Public Class MDIMaint
         Dim generale As New frmGenerale
         generale.MdiParent = Me
         generale.Show()
+    End Sub
+
+    Private Sub MenuStampe_Click(sender As Object, e As EventArgs) Handles MenuStampe.Click
+        Dim stampe As New frmStampe
+        stampe.MdiParent = Me
+        stampe.Show()
+    End Sub
+
+    Private Sub MenuArchivio_Click(sender As Object, e As EventArgs) Handles MenuArchivio.Click
+        Dim archivio As New Archivio
+        archivio.MdiParent = Me
+        m_ChildFormNumber += 1
+        archivio.Show()
     End Sub
 
     Private Sub MenuInformazioni_Click(sender As Object, e As EventArgs) Handles MenuInformazioni.Click

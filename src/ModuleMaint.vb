@@ -4,7 +4,7 @@ Module ModuleMaint
 
     ' ----- Percorsi e nomi
     Public AppPath As String            ' cartella del programma, con "\" finale
-    Public MyPath As String             ' cartella del progetto aperto, con "\" finale
+    Public MyPath As String             ' cartella del progetto aperto, con il separatore finale ("\" su Windows)
     Public WindowsPath As String        ' cartella di Windows
     Public ConnIndice As String         ' inizio della stringa di connessione, a cui segue il file
     Public NomeDataBase As String       ' file del progetto aperto
@@ -52,6 +52,9 @@ Module ModuleMaint
         WindowsPath = Environment.GetFolderPath(Environment.SpecialFolder.Windows)
         ConnIndice = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source="
         Leggi_Chiave(versione, Key_Bit, supervisore, Key_Stampe, Key_Trial)
+        ' ----- L'archivio resta aperto per tutta la sessione
+        aconn = New OleDbConnection(ConnIndice & AppPath & "Template/archivio.arc")
+        aconn.Open()
     End Sub
 
     ''' <summary>
@@ -117,7 +120,7 @@ Module ModuleMaint
 
     ''' <summary>
     ''' Aggiunge in Tab_Con_RP o Tab_Con_AN, sul database CopyConn, il legame tra un controllo
-    ''' (IDTabBot) e un requisito o un'anomalia (KeyID).
+    ''' (IDTabBot) e un requisito o un'anomalia (KeyID). Solo i requisiti hanno fl_stampa.
     ''' </summary>
     Public Sub AddInTargetTabANRP(ByVal idTabBot As Double, ByVal tabella As String, ByVal keyId As Double, ByVal flStampa As Boolean)
         ' solo i legami ai requisiti (Tab_Con_RP) hanno fl_stampa
@@ -146,6 +149,69 @@ Module ModuleMaint
 
     Public Function MyRight(ByVal s As Object, ByVal n As Integer) As String
         Return Right(s & "", n)
+    End Function
+
+    ' ----- Archivio
+
+    ''' <summary>Versione dell'archivio aperto su aconn, letta dalla tabella Versione.</summary>
+    Public Function ControllaVersioneArchivio() As String
+        ControllaVersioneArchivio = ""
+        Dim cmd As New OleDbCommand("select * from Versione", aconn)
+        Dim dr As OleDbDataReader = cmd.ExecuteReader
+        While dr.Read
+            ControllaVersioneArchivio = dr("Versione").ToString
+        End While
+        dr.Close()
+    End Function
+
+    ' ----- Scelta di un file (ClassCerca, frmCerca)
+    Public MyExten As String            ' estensione dei file offerti, senza punto (es. "mnp")
+    Public MiaCaption As String         ' titolo della finestra di scelta
+    Public MyFile As String             ' file scelto, "" se la scelta è annullata
+
+    ''' <summary>
+    ''' Svuota le tabelle di lavoro delle stampe sul progetto aperto. Le tabelle generali
+    ''' (STAMPA_GEN, STAMPA_SOG, STAMPA_ELENCO, STAMPA_TESTATA) restano: Crea_Tabella_GEN le
+    ''' riempie prima di ogni stampa.
+    ''' </summary>
+    Public Sub PulisciTabelle()
+        For Each tabella As String In {"Stampa_Temp", "Stampa_Sub", "Stampa_RP_Schede", "Stampa_Costi"}
+            Dim cmd As New OleDbCommand("DELETE FROM " & tabella, pconn)
+            cmd.ExecuteNonQuery()
+        Next
+    End Sub
+
+    ' ----- Stampe (frmStampe)
+
+    ''' <summary>
+    ''' Il testo di Stringa che segue Dopo (dall'inizio se Dopo è "") fino a Prima (alla fine se
+    ''' Prima è "" o non c'è); "" se Dopo non c'è.
+    ''' </summary>
+    Public Function Estrae_Stringa(ByVal Stringa As String, ByVal Dopo As String, ByVal Prima As String) As String
+        Dim inizio As Integer = 1
+        If Dopo <> "" Then
+            inizio = InStr(Stringa, Dopo)
+            If inizio = 0 Then Return ""
+            inizio += Len(Dopo)
+        End If
+        Dim fine As Integer = 0
+        If Prima <> "" Then fine = InStr(inizio, Stringa, Prima)
+        If fine = 0 Then fine = Len(Stringa) + 1
+        Return Mid(Stringa, inizio, fine - inizio)
+    End Function
+
+    Public Function EsisteFile(ByVal NomeFile As String) As Boolean
+        Return System.IO.File.Exists(NomeFile)
+    End Function
+
+    ''' <summary>
+    ''' Il file temporaneo in cui le stampe scrivono l'immagine di una scheda: sempre lo stesso,
+    ''' cancellato a ogni chiamata perché FilePut non accorcia un file più lungo.
+    ''' </summary>
+    Public Function TempFileImmagine() As String
+        Dim NomeFile As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "MaintPro_immagine.tmp")
+        If System.IO.File.Exists(NomeFile) Then System.IO.File.Delete(NomeFile)
+        Return NomeFile
     End Function
 
     ''' <summary>
