@@ -35,6 +35,17 @@ Partial Public Class Archivio
     ''' </summary>
     Public Sub New()
         InitializeComponent()
+        ' i pannelli si legano ogni volta a voci diverse: i legami tolti vanno spenti
+        SpegniLegamiTolti(Me)
+    End Sub
+
+    ''' <summary>
+    ''' La form è disegnata per uno schermo grande: sotto Mono le tabelle dei pannelli vanno
+    ''' ridotte a parte (ScalaTabelle), come .NET fa da sé.
+    ''' </summary>
+    Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
+        MyBase.ScaleControl(factor, specified)
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then ScalaTabelle(Me, factor)
     End Sub
 
     'Form overrides dispose to clean up the component list.
