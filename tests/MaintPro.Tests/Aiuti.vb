@@ -57,4 +57,17 @@ Public Module Aiuti
         End Using
     End Function
 
+    ''' <summary>Esegue le istruzioni SQL sul file di un database, con una connessione a parte.</summary>
+    Public Sub Esegui(ByVal file As String, ByVal ParamArray sql() As String)
+        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
+            conn.Open()
+            For Each s In sql
+                Using cmd = conn.CreateCommand()
+                    cmd.CommandText = s
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+    End Sub
+
 End Module

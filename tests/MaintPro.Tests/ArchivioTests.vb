@@ -35,13 +35,7 @@ Public Class ArchivioTests
     End Sub
 
     Private Sub Esegui(ByVal sql As String, Optional ByVal file As String = Nothing)
-        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & If(file, Archivio))
-            conn.Open()
-            Using cmd = conn.CreateCommand()
-                cmd.CommandText = sql
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Aiuti.Esegui(If(file, Archivio), sql)
     End Sub
 
     Private Function Conta(ByVal sql As String) As Long

@@ -39,13 +39,7 @@ Public Class ImportaTests
         Dim cartella = IO.Path.Combine(IO.Path.GetTempPath(), "maintpro-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(cartella)
         Dim file = IO.Path.Combine(cartella, "vecchio.mdb")
-        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
-            conn.Open()
-            Using cmd = conn.CreateCommand()
-                cmd.CommandText = Vecchio
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Esegui(file, Vecchio)
         Return file
     End Function
 
@@ -152,16 +146,10 @@ Public Class ImportaTests
     <Fact>
     Public Sub PulisciTabelleSvuotaLeTabelleDiLavoroDelleStampeMaNonQuelleGenerali()
         Dim file = NuovoProgettoDiProva()
-        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
-            conn.Open()
-            Using cmd = conn.CreateCommand()
-                cmd.CommandText = "insert into Stampa_Temp (nscheda) values ('Sc-01'); insert into Stampa_Sub (NomeSub) values ('Su');" &
-                                  "insert into Stampa_RP_Schede (IDTabBot) values (1); insert into Stampa_Costi default values;" &
-                                  "insert into STAMPA_GEN default values; insert into STAMPA_SOG default values;" &
-                                  "insert into STAMPA_ELENCO default values; insert into STAMPA_TESTATA default values;"
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Esegui(file, "insert into Stampa_Temp (nscheda) values ('Sc-01'); insert into Stampa_Sub (NomeSub) values ('Su');" &
+                     "insert into Stampa_RP_Schede (IDTabBot) values (1); insert into Stampa_Costi default values;" &
+                     "insert into STAMPA_GEN default values; insert into STAMPA_SOG default values;" &
+                     "insert into STAMPA_ELENCO default values; insert into STAMPA_TESTATA default values;")
 
         PulisciTabelle()
 

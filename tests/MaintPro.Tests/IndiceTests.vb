@@ -15,15 +15,7 @@ Public Class IndiceTests
     ''' <summary>Un progetto nuovo con le righe date, riaperto perché l'indice le legga.</summary>
     Private Function ProgettoCon(ByVal ParamArray sql() As String) As String
         Dim file = NuovoProgettoDiProva()
-        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
-            conn.Open()
-            For Each s In sql
-                Using cmd = conn.CreateCommand()
-                    cmd.CommandText = s
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
+        Esegui(file, sql)
         Messaggi(Sub() Principale().ApriProgetto(file))
         Return file
     End Function
@@ -573,28 +565,16 @@ Public Class IndiceTests
         ' un archivio con la stessa scheda: un requisito del componente, un controllo e un'anomalia collegati
         Dim arc = IO.Path.Combine(IO.Path.GetDirectoryName(file), "archivio.arc")
         IO.File.Copy(AppPath.Replace("\", "/") & "Template/archivio.arc", arc)
-        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & arc)
-            conn.Open()
-            For Each s In {"insert into Subsistemi (IDSubsistema, nomesubsistema, Vuoto) values (7, 'Strutture', 0)",
+        Esegui(arc, "insert into Subsistemi (IDSubsistema, nomesubsistema, Vuoto) values (7, 'Strutture', 0)",
                            "insert into Componenti (IDComponente, IDSubsistema, nomecomponente, IDModello) values (8, 7, 'Pilastri', 8)",
                            "insert into Schede (IDSchede, IDComponente, nomeschede, descrizione) values (9, 8, 'Pilastro in c.a.', 'Elemento verticale')",
                            "insert into Des_componenti (PrimaryKey, IDComponente, bottone, Titolo) values (20, '8', 'bot4', 'Resistenza')",
                            "insert into Tab_Bottoni (IDTabBot, IDSchede, IDBottoni, Titolo) values (30, 9, 'B_cont', 'Verifica')",
                            "insert into Tab_Bottoni (IDTabBot, IDSchede, IDBottoni, Titolo) values (31, 9, 'B_anom', 'Fessure')",
                            "insert into Tab_Con_RP (IDTabBot, KeyID, fl_stampa) values (30, 20, 1)",
-                           "insert into Tab_Con_AN (IDTabBot, KeyID) values (30, 31)"}
-                Dim cmd = conn.CreateCommand()
-                cmd.CommandText = s
-                cmd.ExecuteNonQuery()
-            Next
-        End Using
+                           "insert into Tab_Con_AN (IDTabBot, KeyID) values (30, 31)")
         ' il requisito è già nel componente del progetto
-        Dim conp As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
-        conp.Open()
-        Dim c = conp.CreateCommand()
-        c.CommandText = "insert into Des_componenti (IDComponente, bottone, Titolo) values ('1', 'bot4', 'Resistenza')"
-        c.ExecuteNonQuery()
-        conp.Close()
+        Esegui(file, "insert into Des_componenti (IDComponente, bottone, Titolo) values ('1', 'bot4', 'Resistenza')")
 
         ' la scheda come Archivio la passa: nodo con le chiavi dell'archivio, CopyConn sull'archivio
         Dim scheda As New TreeNode("Pilastro in c.a.") With {.Name = "9 IDSche", .Tag = "Schede"}
@@ -603,6 +583,7 @@ Public Class IndiceTests
         subs.Nodes.Add(compo)
         compo.Nodes.Add(scheda)
         Clic(Ind().TVIndice, Ind().TVIndice.Nodes(0))
+        Dim archivio = aconn
         aconn = Activator.CreateInstance(pconn.GetType(), ConnIndice & arc)
         aconn.Open()
         Try
@@ -611,7 +592,7 @@ Public Class IndiceTests
             Ind().InserisciNuovoElementoTVIndice("Archivio")
         Finally
             aconn.Close()
-            aconn = Nothing
+            aconn = archivio
         End Try
 
         Assert.Equal("Pilastro in c.a.", Nodo(Ind().TVIndice, "1 IDComp").Nodes(0).Text)

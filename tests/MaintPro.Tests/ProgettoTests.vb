@@ -42,13 +42,8 @@ Public Class ProgettoTests
     <Fact>
     Public Sub DatiGeneraliSalvanoIDatiDellOperaEUnaDataVuota()
         Dim file = NuovoProgettoDiProva()
-        Dim conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
-        conn.Open()
-        Dim cmd = conn.CreateCommand()
         ' l'opera che l'Indice ha creato aprendo il progetto nuovo
-        cmd.CommandText = "update Fabbricati set IDOpera = 'Scuola', datacostru = '2001-02-03 00:00:00', dataristru = '2005-06-07 00:00:00' where IDFabbricato = 1"
-        cmd.ExecuteNonQuery()
-        conn.Close()
+        Esegui(file, "update Fabbricati set IDOpera = 'Scuola', datacostru = '2001-02-03 00:00:00', dataristru = '2005-06-07 00:00:00' where IDFabbricato = 1")
         Principale().ApriProgetto(file)
 
         Principale().MenuGenerale.PerformClick()

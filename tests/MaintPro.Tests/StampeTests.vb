@@ -10,46 +10,38 @@ Public Class StampeTests
     ''' <summary>Un progetto nuovo (l'Indice che si apre vi mette l'opera 1), riempito con istruzioni SQL sul suo file.</summary>
     Private Function ProgettoConElementi() As String
         Dim file = NuovoProgettoDiProva()
-        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
-            conn.Open()
-            Dim sql As New List(Of String) From {
-                "update Fabbricati set IDOpera = 'Scuola Verdi', descrizione = 'Edificio scolastico', citta = 'Brescia', via = 'Via Roma 1', prov = 'BS', datacostru = '1975-09-01 00:00:00', Topera = 'Ampliamento scuola media', Dopera = 'Nuove aule al piano primo', Studio = 'Studio Tecnico Rossi' where IDFabbricato = 1",
-                "insert into Tab_Ditte (ID, Descrizione) values (1, 'Ditta Elettra')",
-                "insert into Tab_Controllo (ID, Descrizione) values (1, 'Controllo a vista')",
-                "insert into Tab_CL_Requisiti (ID_Req, Descrizione) values (2, 'Sicurezza')"}
-            Dim nomi = {{"Generico", "Impianto elettrico", "Quadro generale", "Interruttore differenziale"},
-                        {"Strutturale", "Strutture portanti", "Pilastri", "Pilastro in calcestruzzo"},
-                        {"Verde", "Aree verdi", "Prato", "Tappeto erboso"},
-                        {"Aria", "Qualità dell'aria", "Ventilazione", "Filtro aria"}}
-            For i = 0 To 3
-                Dim n = i + 1, b = i * 9
-                sql.Add($"insert into Subsistemi (IDSubsistema, IDFabbricato, nomesubsistema, descrizione, Vuoto, IDInserimento) values ({n}, 1, '{nomi(i, 1).Replace("'", "''")}', 'Descrizione {nomi(i, 0)}', {If(i = 0, 0, i)}, {n})")
-                sql.Add($"insert into Componenti (IDComponente, IDFabbricato, IDSubsistema, nomecomponente, IDModello, descrizione, IDInserimento) values ({n}, 1, {n}, '{nomi(i, 2)}', 8, 'Componente {nomi(i, 0)}', 1)")
-                sql.Add($"insert into Schede (IDSchede, IDFabbricato, IDComponente, nomeschede, descrizione, usocorretto, IDInserimento) values ({n}, 1, {n}, '{nomi(i, 3)}', 'Scheda {nomi(i, 0)}', 'Uso corretto {nomi(i, 0)}', 1)")
-                sql.Add($"insert into Des_componenti (IDComponente, IDFabbricato, bottone, titolo, descrizione, luogo, repertorio) values ('{n}', 1, 'bot2', 'Ubicazione {nomi(i, 0)}', 'Dove si trova', 'Piano terra', 'Tavola 3')")
-                sql.Add($"insert into Des_componenti (IDComponente, IDFabbricato, bottone, titolo, descrizione) values ('{n}', 1, 'bot3', 'Documentazione {nomi(i, 0)}', 'Manuale del fornitore')")
-                sql.Add($"insert into Des_componenti (PrimaryKey, IDComponente, IDFabbricato, bottone, titolo, descrizione, prestazioni, livelli_minimi, normativa, mm, classe_req) values ({n * 10}, '{n}', 1, 'bot4', 'Requisito {nomi(i, 0)}', 'Resistenza', 'Prestazione {nomi(i, 0)}', 'Livello minimo', 'UNI 11257', 1, 2)")
-                Dim voci = {"B_diag', 'Diagnostica {0}', 0, 0, 0, '",
-                            "B_anom', 'Anomalia {0}', 0, 0, 0, '",
-                            "B_cont', 'Controllo utente {0}', 1, 0, 0, '6",
-                            "B_cont', 'Controllo ditta {0}', 0, 1, 1, '12",
-                            "B_inma', 'Intervento utente {0}', 1, 0, 0, '1",
-                            "B_inma', 'Intervento ditta {0}', 0, 1, 1, '2",
-                            "B_note', 'Nota {0}', 0, 0, 0, '",
-                            "B_isdi', 'Fine vita {0}', 0, 0, 1, '17 01 01"}
-                For v = 0 To voci.Length - 1
-                    sql.Add($"insert into Tab_Bottoni (IDTabBot, IDSchede, IDBottoni, Titolo, Utente, Ditta, Procedura, Periodicita, Descrizione, Durata, Costo, Cadenza, Scadenza) values ({b + v + 1}, {n}, '{String.Format(voci(v), nomi(i, 0))}', 'Descrizione voce {v + 1}', 1, 100, '{If(v = 7, "", "Mesi")}', '2024-01-10 00:00:00')")
-                Next
-                sql.Add($"insert into Tab_Con_RP (IDTabBot, KeyID, fl_stampa) values ({b + 3}, {n * 10}, 1)")
-                sql.Add($"insert into Tab_Con_AN (IDTabBot, KeyID) values ({b + 3}, {b + 2})")
+        Dim sql As New List(Of String) From {
+            "update Fabbricati set IDOpera = 'Scuola Verdi', descrizione = 'Edificio scolastico', citta = 'Brescia', via = 'Via Roma 1', prov = 'BS', datacostru = '1975-09-01 00:00:00', Topera = 'Ampliamento scuola media', Dopera = 'Nuove aule al piano primo', Studio = 'Studio Tecnico Rossi' where IDFabbricato = 1",
+            "insert into Tab_Ditte (ID, Descrizione) values (1, 'Ditta Elettra')",
+            "insert into Tab_Controllo (ID, Descrizione) values (1, 'Controllo a vista')",
+            "insert into Tab_CL_Requisiti (ID_Req, Descrizione) values (2, 'Sicurezza')"}
+        Dim nomi = {{"Generico", "Impianto elettrico", "Quadro generale", "Interruttore differenziale"},
+                    {"Strutturale", "Strutture portanti", "Pilastri", "Pilastro in calcestruzzo"},
+                    {"Verde", "Aree verdi", "Prato", "Tappeto erboso"},
+                    {"Aria", "Qualità dell'aria", "Ventilazione", "Filtro aria"}}
+        For i = 0 To 3
+            Dim n = i + 1, b = i * 9
+            sql.Add($"insert into Subsistemi (IDSubsistema, IDFabbricato, nomesubsistema, descrizione, Vuoto, IDInserimento) values ({n}, 1, '{nomi(i, 1).Replace("'", "''")}', 'Descrizione {nomi(i, 0)}', {If(i = 0, 0, i)}, {n})")
+            sql.Add($"insert into Componenti (IDComponente, IDFabbricato, IDSubsistema, nomecomponente, IDModello, descrizione, IDInserimento) values ({n}, 1, {n}, '{nomi(i, 2)}', 8, 'Componente {nomi(i, 0)}', 1)")
+            sql.Add($"insert into Schede (IDSchede, IDFabbricato, IDComponente, nomeschede, descrizione, usocorretto, IDInserimento) values ({n}, 1, {n}, '{nomi(i, 3)}', 'Scheda {nomi(i, 0)}', 'Uso corretto {nomi(i, 0)}', 1)")
+            sql.Add($"insert into Des_componenti (IDComponente, IDFabbricato, bottone, titolo, descrizione, luogo, repertorio) values ('{n}', 1, 'bot2', 'Ubicazione {nomi(i, 0)}', 'Dove si trova', 'Piano terra', 'Tavola 3')")
+            sql.Add($"insert into Des_componenti (IDComponente, IDFabbricato, bottone, titolo, descrizione) values ('{n}', 1, 'bot3', 'Documentazione {nomi(i, 0)}', 'Manuale del fornitore')")
+            sql.Add($"insert into Des_componenti (PrimaryKey, IDComponente, IDFabbricato, bottone, titolo, descrizione, prestazioni, livelli_minimi, normativa, mm, classe_req) values ({n * 10}, '{n}', 1, 'bot4', 'Requisito {nomi(i, 0)}', 'Resistenza', 'Prestazione {nomi(i, 0)}', 'Livello minimo', 'UNI 11257', 1, 2)")
+            Dim voci = {"B_diag', 'Diagnostica {0}', 0, 0, 0, '",
+                        "B_anom', 'Anomalia {0}', 0, 0, 0, '",
+                        "B_cont', 'Controllo utente {0}', 1, 0, 0, '6",
+                        "B_cont', 'Controllo ditta {0}', 0, 1, 1, '12",
+                        "B_inma', 'Intervento utente {0}', 1, 0, 0, '1",
+                        "B_inma', 'Intervento ditta {0}', 0, 1, 1, '2",
+                        "B_note', 'Nota {0}', 0, 0, 0, '",
+                        "B_isdi', 'Fine vita {0}', 0, 0, 1, '17 01 01"}
+            For v = 0 To voci.Length - 1
+                sql.Add($"insert into Tab_Bottoni (IDTabBot, IDSchede, IDBottoni, Titolo, Utente, Ditta, Procedura, Periodicita, Descrizione, Durata, Costo, Cadenza, Scadenza) values ({b + v + 1}, {n}, '{String.Format(voci(v), nomi(i, 0))}', 'Descrizione voce {v + 1}', 1, 100, '{If(v = 7, "", "Mesi")}', '2024-01-10 00:00:00')")
             Next
-            For Each s In sql
-                Using cmd = conn.CreateCommand()
-                    cmd.CommandText = s
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
+            sql.Add($"insert into Tab_Con_RP (IDTabBot, KeyID, fl_stampa) values ({b + 3}, {n * 10}, 1)")
+            sql.Add($"insert into Tab_Con_AN (IDTabBot, KeyID) values ({b + 3}, {b + 2})")
+        Next
+        Esegui(file, sql.ToArray())
         Return file
     End Function
 
@@ -110,12 +102,7 @@ Public Class StampeTests
     Public Sub CostiNelPeriodoConIlTotaleEFineAnteriorAInizioRifiutata()
         Dim file = ProgettoConElementi()
         ' un controllo che scade dopo il periodo
-        Using conn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
-            conn.Open()
-            Dim cmd = conn.CreateCommand()
-            cmd.CommandText = "update Tab_Bottoni set Scadenza = '2025-03-01 00:00:00' where IDTabBot = 3"
-            cmd.ExecuteNonQuery()
-        End Using
+        Esegui(file, "update Tab_Bottoni set Scadenza = '2025-03-01 00:00:00' where IDTabBot = 3")
         Dim stampe = ApriStampe()
         stampe.TSBDisattiva.PerformClick()
         stampe.Ck_Costi.Checked = True
