@@ -333,7 +333,8 @@ SEXIB2:
                         RTBBot4Prest.DataBindings.Add("Text", CompoDesBS, "prestazioni", True, DataSourceUpdateMode.OnPropertyChanged)
                         RTBBot4Liv.DataBindings.Add("Text", CompoDesBS, "livelli_minimi", True, DataSourceUpdateMode.OnPropertyChanged)
                         RTBBot4Norm.DataBindings.Add("Text", CompoDesBS, "normativa", True, DataSourceUpdateMode.OnPropertyChanged)
-                        CheckBBot3Man.DataBindings.Add("CheckState", CompoDesBS, "mm", True, DataSourceUpdateMode.OnPropertyChanged)
+                        ' Checked e non CheckState: su Mono CheckState non si lega a un campo Sì/No.
+                        CheckBBot3Man.DataBindings.Add("Checked", CompoDesBS, "mm", True, DataSourceUpdateMode.OnPropertyChanged)
                         With SplitContCompo
                             .Panel2.Controls.Add(SplitContBottoni)
                             .Panel2Collapsed = False
@@ -428,7 +429,7 @@ SEXIB2:
                         RTBBot5Des.DataBindings.Add("Text", TabBottoniBS, "Descrizione", True, DataSourceUpdateMode.OnPropertyChanged)
                         NumericUpDown5Dur.DataBindings.Add("Text", TabBottoniBS, "Durata", True, DataSourceUpdateMode.OnPropertyChanged)
                         NumericUpDown5Per.DataBindings.Add("Text", TabBottoniBS, "Periodicita", True, DataSourceUpdateMode.OnPropertyChanged)
-                        CheckBBot5Utente.DataBindings.Add("CheckState", TabBottoniBS, "Utente", True, DataSourceUpdateMode.OnPropertyChanged)
+                        CheckBBot5Utente.DataBindings.Add("Checked", TabBottoniBS, "Utente", True, DataSourceUpdateMode.OnPropertyChanged)
                         TBBot5Euro.DataBindings.Add("Text", TabBottoniBS, "Costo", True, DataSourceUpdateMode.OnPropertyChanged)
 
                         ComboBox5Cad.DataBindings.Add("Text", TabBottoniBS, "Cadenza", True, DataSourceUpdateMode.OnPropertyChanged)
@@ -525,7 +526,7 @@ SEXIB2:
                         RTBBot5Des.DataBindings.Add("Text", TabBottoniBS, "Descrizione", True, DataSourceUpdateMode.OnPropertyChanged)
                         NumericUpDown5Dur.DataBindings.Add("Text", TabBottoniBS, "Durata", True, DataSourceUpdateMode.OnPropertyChanged)
                         NumericUpDown5Per.DataBindings.Add("Text", TabBottoniBS, "Periodicita", True, DataSourceUpdateMode.OnPropertyChanged)
-                        CheckBBot5Utente.DataBindings.Add("CheckState", TabBottoniBS, "Utente", True, DataSourceUpdateMode.OnPropertyChanged)
+                        CheckBBot5Utente.DataBindings.Add("Checked", TabBottoniBS, "Utente", True, DataSourceUpdateMode.OnPropertyChanged)
                         TBBot5Euro.DataBindings.Add("Text", TabBottoniBS, "Costo", True, DataSourceUpdateMode.OnPropertyChanged)
                         ComboBox5Cad.DataBindings.Add("Text", TabBottoniBS, "Cadenza", True, DataSourceUpdateMode.OnPropertyChanged)
                         TBBot5Sca.DataBindings.Add("Text", TabBottoniBS, "Scadenza", True, DataSourceUpdateMode.OnPropertyChanged)

@@ -8,6 +8,8 @@ Public Class frmCerca
         OFDCerca.Title = MiaCaption
         OFDCerca.Filter = "File " & MyExten & " (*." & MyExten & ")|*." & MyExten
         OFDCerca.FileName = ""
+        ' la cartella corrente: quella che Mono ricorda può non esistere più
+        OFDCerca.InitialDirectory = CurDir()
         If OFDCerca.ShowDialog() = DialogResult.OK Then
             MyFile = OFDCerca.FileName
         Else
