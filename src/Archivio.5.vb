@@ -104,6 +104,7 @@ Partial Public Class Archivio
                                 ' TLPBot2 is attached but collapsed, so only the first panel shows
                                 ' at first.
                                 .Panel2Collapsed = True
+                                .Panel1Collapsed = False
                                 .Visible = True
                             End With
                             With TLPBot1
@@ -139,6 +140,7 @@ Partial Public Class Archivio
                                 .Panel2.Controls.Add(TLPBot4)
                                 .Dock = DockStyle.Fill
                                 .Panel2Collapsed = True
+                                .Panel1Collapsed = False
                                 .Visible = True
                             End With
                             With TLPBot3
@@ -244,6 +246,7 @@ Partial Public Class Archivio
                                 .Panel2.Controls.Add(TLPBot6)
                                 .Dock = DockStyle.Fill
                                 .Panel2Collapsed = True
+                                .Panel1Collapsed = False
                                 .Visible = True
                                 .SplitterDistance = Me.Width / 3
                             End With
@@ -350,7 +353,7 @@ Partial Public Class Archivio
                             LabelBot1Nome.Text = TBBot1Nome.Text
                         Case "B_isdi"
                             RTBBot7Des.DataBindings.Add("Text", TabBottoniBS, "Descrizione", True, DataSourceUpdateMode.OnPropertyChanged)
-                            TBBot7CER.DataBindings.Add("Text", TabBottoniBS, "Codice", True, DataSourceUpdateMode.OnPropertyChanged)
+                            TBBot7CER.DataBindings.Add("Text", TabBottoniBS, "Periodicita", True, DataSourceUpdateMode.OnPropertyChanged)
                             With SplitContCompo
                                 .Panel2.Controls.Add(TLPBot7)
                                 .Panel2Collapsed = False

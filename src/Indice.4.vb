@@ -310,6 +310,7 @@ SEXIB2:
                             ' layouts where a second page is docked, and hidden where TLPBot1
                             ' stands alone.
                             .Panel2Collapsed = True
+                            .Panel1Collapsed = False
                             .Visible = True
                         End With
 
@@ -348,6 +349,7 @@ SEXIB2:
                             .Panel2.Controls.Add(TLPBot4)
                             .Dock = DockStyle.Fill
                             .Panel2Collapsed = True
+                            .Panel1Collapsed = False
                             .Visible = True
                         End With
 
@@ -461,6 +463,7 @@ SEXIB2:
                             .Panel2.Controls.Add(TLPBot6)
                             .Dock = DockStyle.Fill
                             .Panel2Collapsed = True
+                            .Panel1Collapsed = False
                             .Visible = True
                             .SplitterDistance = CType(Me.Width / 3, Integer)
                         End With

@@ -246,6 +246,17 @@ Module ModuleMaint
         Next
     End Sub
 
+    ''' <summary>
+    ''' La riga nuova della griglia di Mono perde quello che vi si scrive (e la griglia si rompe):
+    ''' in fondo c'è invece una riga vuota della tabella, e un'altra si aggiunge appena l'ultima
+    ''' riceve un valore.
+    ''' </summary>
+    Public Sub RigaVuotaInFondo(ByVal griglia As DataGridView, ByVal tabella As DataTable)
+        griglia.AllowUserToAddRows = False
+        tabella.Rows.Add()
+        AddHandler griglia.CellValueChanged, Sub(sender, e) If e.RowIndex = griglia.RowCount - 1 Then tabella.Rows.Add()
+    End Sub
+
     Private Sub SpegniLegami(ByVal sender As Object, ByVal e As System.ComponentModel.CollectionChangeEventArgs)
         If e.Action = System.ComponentModel.CollectionChangeAction.Add Then Exit Sub
         Dim legami As IEnumerable = If(e.Action = System.ComponentModel.CollectionChangeAction.Remove, {e.Element}, sender)

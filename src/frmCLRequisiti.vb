@@ -20,6 +20,7 @@ Public Class frmCLRequisiti
         DGVRequisiti.DataSource = RequisitiBS
         ' La chiave la assegna il database
         DGVRequisiti.Columns("ID_Req").ReadOnly = True
+        RigaVuotaInFondo(DGVRequisiti, RequisitiTable)
     End Sub
 
     ''' <summary>
@@ -30,8 +31,7 @@ Public Class frmCLRequisiti
             Me.Validate()
             DGVRequisiti.EndEdit()
             RequisitiBS.EndEdit()
-            ' la griglia di Mono lascia una riga vuota dove è andato il primo testo scritto
-            ' nella riga nuova: non è un dato
+            ' le righe rimaste vuote (quella in fondo) non sono dati
             For Each riga As DataRow In RequisitiTable.Select("Descrizione is null and ClEsigenza is null", "", DataViewRowState.Added)
                 riga.Delete()
             Next

@@ -20,6 +20,7 @@ Public Class frmControlli
         DGVControlli.DataSource = ControlliBS
         ' La chiave la assegna il database
         DGVControlli.Columns("ID").ReadOnly = True
+        RigaVuotaInFondo(DGVControlli, ControlliTable)
     End Sub
 
     ''' <summary>
@@ -30,8 +31,7 @@ Public Class frmControlli
             Me.Validate()
             DGVControlli.EndEdit()
             ControlliBS.EndEdit()
-            ' la griglia di Mono lascia una riga vuota dove è andato il primo testo scritto
-            ' nella riga nuova: non è un dato
+            ' le righe rimaste vuote (quella in fondo) non sono dati
             For Each riga As DataRow In ControlliTable.Select("Descrizione is null and Codice is null", "", DataViewRowState.Added)
                 riga.Delete()
             Next

@@ -20,6 +20,7 @@ Public Class frmDitte
         DGVDitte.DataSource = DitteBS
         ' La chiave la assegna il database
         DGVDitte.Columns("ID").ReadOnly = True
+        RigaVuotaInFondo(DGVDitte, DitteTable)
     End Sub
 
     ''' <summary>
@@ -30,8 +31,7 @@ Public Class frmDitte
             Me.Validate()
             DGVDitte.EndEdit()
             DitteBS.EndEdit()
-            ' la griglia di Mono lascia una riga vuota dove è andato il primo testo scritto
-            ' nella riga nuova: non è un dato
+            ' le righe rimaste vuote (quella in fondo) non sono dati
             For Each riga As DataRow In DitteTable.Select("Descrizione is null and Codice is null", "", DataViewRowState.Added)
                 riga.Delete()
             Next

@@ -199,11 +199,10 @@ Partial Public Class frmStampe
                         ' the loop moves on to the next component.
                         Try
                             ' The card query runs a second time. This pass writes the procedure,
-                            ' anomaly and check rows and never calls VerificaScheda. It therefore
-                            ' covers every card the query returns, including cards that got no
-                            ' card row above.
+                            ' anomaly and check rows of the cards that got a card row above.
                             RdSchede = cScheda.ExecuteReader
                             While RdSchede.Read
+                                If Not VerificaScheda(RdSchede!idschede) Then Continue While
                                 nscheda = RdSchede!Codice
                                 ' RICICLAGGIO 
                                 Dim strKProc As String = "select * from Tab_Bottoni where IDBottoni='B_isdi' and IDSchede = ? order by IDSchede"

@@ -383,7 +383,7 @@ Public Class ArchivioTests
         arc.TBBot7CER.Text = "17 01 01"
         Evento(arc.ComboBox7Vita, "OnLostFocus")
         Assert.Equal(2L, Valore(Archivio, "select Procedura from Tab_Bottoni where IDTabBot = 3"))
-        Assert.Equal("17 01 01", Valore(Archivio, "select Codice from Tab_Bottoni where IDTabBot = 3"))
+        Assert.Equal("17 01 01", Valore(Archivio, "select Periodicita from Tab_Bottoni where IDTabBot = 3"))
         Chiudi(arc)
     End Sub
 
@@ -599,6 +599,24 @@ Public Class ArchivioTests
         testi = Messaggi(Sub() arc.TSPAddSub.PerformClick())
         Assert.Equal({"Sono stati inseriti già 20 elementi!"}, testi)
         Assert.Equal(25L, Conta("Subsistemi"))
+        Chiudi(arc)
+    End Sub
+
+    <Fact>
+    Public Sub DopoLaSecondaPaginaUnAltraVoceSiApreSullaPrima()
+        ArchivioDiProva(RAMO & "INSERT INTO Des_componenti (IDComponente, bottone, Titolo) VALUES ('1','bot3','Manuale'),('1','bot3','Schemi'),('1','bot4','Durata');" &
+                        "INSERT INTO Tab_Bottoni (IDSchede, IDBottoni, Titolo) VALUES (1,'B_cont','Pulizia');")
+        Dim arc = Apri()
+        Dim prova = Sub(elemento As String, prima As String, avanti As Button, seconda As String, pagina As Control)
+                        DoppioClic(Nodo(arc.TVArchivio, elemento))
+                        Clic(Nodo(arc.TVCompoA, prima))
+                        avanti.PerformClick()
+                        Clic(Nodo(arc.TVCompoA, seconda))
+                        Assert.True(pagina.Visible, seconda)
+                    End Sub
+        prova("Pilastri", "Manuale", arc.BTNRight1, "Schemi", arc.TLPBot1)
+        prova("Pilastri", "Resistenza", arc.BTNRight3, "Durata", arc.TLPBot3)
+        prova("Pilastro", "Verifica", arc.BTNRight5, "Pulizia", arc.TLPBot5)
         Chiudi(arc)
     End Sub
 

@@ -83,6 +83,20 @@ Public Class IndiceTests
         timer.Dispose()
         Assert.True(fatto)
     End Sub
+
+    ''' <summary>
+    ''' Scrive le coppie (descrizione, codice) nella griglia come l'utente: nella riga vuota in
+    ''' fondo, Tab tra le due celle, Invio, poi un clic sulla riga vuota che segue.
+    ''' </summary>
+    Private Sub Scrivi(ByVal griglia As DataGridView, ByVal ParamArray valori() As String)
+        Dim tasto = GetType(DataGridView).GetMethod("ProcessDialogKey", BindingFlags.NonPublic Or BindingFlags.Instance)
+        For n = 0 To valori.Length - 1
+            If n Mod 2 = 0 Then griglia.CurrentCell = griglia.Rows(griglia.RowCount - 1).Cells(1)
+            griglia.BeginEdit(True)
+            griglia.EditingControl.Text = valori(n)
+            tasto.Invoke(griglia, {If(n Mod 2 = 0, Keys.Tab, Keys.Enter)})
+        Next
+    End Sub
 #End Region
 
 #Region "Lavori (I1-I18)"
@@ -408,30 +422,19 @@ Public Class IndiceTests
         Dim file = ProgettoCon(Base)
         NuovaVoce("B_cont")
         Dim i = Ind()
-        ConDialogo(Of frmDitte)(Sub() i.BTN5Ditte.PerformClick(),
-                                Sub(f)
-                                    Dim bs As BindingSource = f.DGVDitte.DataSource
-                                    CType(bs.DataSource, DataTable).Rows.Add()("Descrizione") = "Edil Rossi"
-                                End Sub)
-        Assert.Equal("Edil Rossi", i.ComboBox5Ditta.Items(0).Value)
-        ConDialogo(Of frmControlli)(Sub() i.BTN5An.PerformClick(),
-                                    Sub(f)
-                                        Dim bs As BindingSource = f.DGVControlli.DataSource
-                                        CType(bs.DataSource, DataTable).Rows.Add()("Descrizione") = "A vista"
-                                    End Sub)
-        Assert.Equal("A vista", i.ComboBox5Pro.Items(0).Value)
-        Assert.Equal("Edil Rossi|A vista", Valore(file, "select (select Descrizione from Tab_Ditte) || '|' || (select Descrizione from Tab_Controllo)"))
+        ConDialogo(Of frmDitte)(Sub() i.BTN5Ditte.PerformClick(), Sub(f) Scrivi(f.DGVDitte, "Edil Rossi", "ER", "Idro Bianchi", "IB"))
+        Assert.Equal({"Edil Rossi", "Idro Bianchi"}, i.ComboBox5Ditta.Items.Cast(Of Object).Select(Function(v) v.Value).ToArray())
+        ConDialogo(Of frmControlli)(Sub() i.BTN5An.PerformClick(), Sub(f) Scrivi(f.DGVControlli, "A vista", "AV", "Strumentale", "ST"))
+        Assert.Equal({"A vista", "Strumentale"}, i.ComboBox5Pro.Items.Cast(Of Object).Select(Function(v) v.Value).ToArray())
+        Assert.Equal("Edil Rossi ER,Idro Bianchi IB|A vista AV,Strumentale ST", Valore(file, "select (select group_concat(Descrizione || ' ' || Codice) from Tab_Ditte) || '|' || (select group_concat(Descrizione || ' ' || Codice) from Tab_Controllo)"))
 
         Clic(i.TVIndice, Nodo(i.TVIndice, "1 IDComp"), True)
         Clic(i.TVCompoI, Nodo(i.TVCompoI, "4 IDBot"))
         i.TSPCompoAdd.PerformClick()
         Clic(i.TVCompoI, Nodo(i.TVCompoI, "4 IDBot").Nodes(0))
-        ConDialogo(Of frmCLRequisiti)(Sub() i.BTNReq.PerformClick(),
-                                      Sub(f)
-                                          Dim bs As BindingSource = f.DGVRequisiti.DataSource
-                                          CType(bs.DataSource, DataTable).Rows.Add()("Descrizione") = "Benessere"
-                                      End Sub)
-        Assert.Contains("Benessere", i.ComboBox3ClReq.Items.Cast(Of Object).Select(Function(v) CStr(v.Value)).ToList())
+        ConDialogo(Of frmCLRequisiti)(Sub() i.BTNReq.PerformClick(), Sub(f) Scrivi(f.DGVRequisiti, "Benessere", "B", "Fruibilità", "F"))
+        Assert.Equal({"Benessere", "Fruibilità", "Non definita"}, i.ComboBox3ClReq.Items.Cast(Of Object).Select(Function(v) CStr(v.Value)).ToArray())
+        Assert.Equal("Non definita,Benessere B,Fruibilità F", Valore(file, "select group_concat(trim(Descrizione || ' ' || ifnull(ClEsigenza, ''))) from Tab_CL_Requisiti"))
 
         ' l'elenco CER si apre col programma dei PDF (qui un sostituto di xdg-open che annota il file)
         Dim cartella = IO.Path.GetDirectoryName(file)
@@ -506,6 +509,25 @@ Public Class IndiceTests
         Principale().ChiudiProgetto()
         Assert.Equal(18L, Valore(file, "select count(*) from Schede"))
         Assert.Equal(1L, Valore(file, "select count(*) from Subsistemi"))
+    End Sub
+
+    <Fact>
+    Public Sub DopoLaSecondaPaginaUnAltraVoceSiApreSullaPrima()
+        ProgettoCon(Base.Concat({
+            "insert into Des_componenti (IDComponente, bottone, Titolo) values ('1', 'bot3', 'Manuale'), ('1', 'bot3', 'Schemi'), ('1', 'bot4', 'Resistenza'), ('1', 'bot4', 'Durata')",
+            "insert into Tab_Bottoni (IDSchede, IDBottoni, Titolo) values (1, 'B_cont', 'Verifica'), (1, 'B_cont', 'Pulizia')"}).ToArray())
+        Dim i = Ind()
+        Dim prova = Sub(elemento As String, gruppo As String, avanti As Button, pagina As Control)
+                        Clic(i.TVIndice, Nodo(i.TVIndice, elemento), True)
+                        Clic(i.TVCompoI, Nodo(i.TVCompoI, gruppo).Nodes(0))
+                        avanti.PerformClick()
+                        Clic(i.TVCompoI, Nodo(i.TVCompoI, gruppo).Nodes(1))
+                        Assert.True(pagina.Visible, gruppo)
+                    End Sub
+        prova("1 IDComp", "3 IDBot", i.BTNRight1, i.TLPBot1)
+        prova("1 IDComp", "4 IDBot", i.BTNRight3, i.TLPBot3)
+        prova("1 IDSche", "B_cont", i.BTNRight5, i.TLPBot5)
+        Principale().ChiudiProgetto()
     End Sub
 
     <Fact>

@@ -40,7 +40,7 @@ Public Class ProgettoTests
     End Sub
 
     <Fact>
-    Public Sub DatiGeneraliSalvanoIDatiDellOperaEUnaDataVuota()
+    Public Sub DatiGeneraliSalvanoIDatiDellOperaUnaDataScrittaEUnaVuota()
         Dim file = NuovoProgettoDiProva()
         ' l'opera che l'Indice ha creato aprendo il progetto nuovo
         Esegui(file, "update Fabbricati set IDOpera = 'Scuola', datacostru = '2001-02-03 00:00:00', dataristru = '2005-06-07 00:00:00' where IDFabbricato = 1")
@@ -51,6 +51,8 @@ Public Class ProgettoTests
         generale.RTBOpera.Text = "Ampliamento scuola media"
         generale.TBCitta.Text = "Brescia"
         generale.TBProvincia.Text = "BS"
+        ' la data come la chiede la casella (gg/mm/aaaa), sul sistema italiano del programma
+        generale.TBCos.Text = "15/03/1987"
         generale.TBRis.Text = ""
         generale.TSButtonEsci.PerformClick()
 
@@ -63,7 +65,7 @@ Public Class ProgettoTests
         Assert.Equal("BS", generale.TBProvincia.Text)
         Principale().ChiudiProgetto()
         Assert.IsType(Of DBNull)(Valore(file, "select dataristru from Fabbricati"))
-        Assert.Equal(#2/3/2001#, CDate(Valore(file, "select datacostru from Fabbricati")))
+        Assert.Equal(#3/15/1987#, CDate(Valore(file, "select datacostru from Fabbricati")))
     End Sub
 
     <Fact>

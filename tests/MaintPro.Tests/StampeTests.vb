@@ -99,6 +99,24 @@ Public Class StampeTests
     End Sub
 
     <Fact>
+    Public Sub FineVitaSoloLeSchedeRiciclabiliConLeLoroVoci()
+        Dim file = ProgettoConElementi()
+        ' la scheda strutturale non ha procedura di fine vita (0)
+        Esegui(file, "update Tab_Bottoni set Procedura = 0 where IDTabBot = 17")
+        Dim stampe = ApriStampe()
+
+        Assert.Empty(Stampa(stampe, "Ck_fv", "Ck_fv_an", "Ck_fv_co", "Ck_fv_in"))
+
+        Dim testo = Documento("_fv.RTF")
+        Assert.Contains("Sc-001/An-001 Anomalia Generico", testo)
+        For Each voce In {"Pilastro in calcestruzzo", "Anomalia Strutturale", "Controllo ditta Strutturale", "Intervento utente Strutturale"}
+            Assert.DoesNotContain(voce, testo)
+        Next
+        stampe.TSPEsci.PerformClick()
+        Principale().ChiudiProgetto()
+    End Sub
+
+    <Fact>
     Public Sub CostiNelPeriodoConIlTotaleEFineAnteriorAInizioRifiutata()
         Dim file = ProgettoConElementi()
         ' un controllo che scade dopo il periodo
