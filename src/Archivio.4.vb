@@ -353,7 +353,7 @@ Partial Public Class Archivio
             .Nodes.Clear()
         End With
 
-        Dim NomeCompo As String = Replace(GbNodeArc.Text.ToString, "'", "''")
+        Dim NomeCompo As String = GbNodeArc.Text.ToString
 
         Dim nodo As TreeNode = TVCompoA.Nodes.Add(My_IdCompo.ToString, NomeCompo, 4, 4)
         nodo.Tag = "Componente"
