@@ -262,6 +262,9 @@ Partial Public Class Archivio
                             ' text; the returned description is then shown. If no ID matches, the
                             ' text becomes "".
                             ComboBox5Ditta.Text = AddItemsCMB("select * from Tab_Ditte order by Descrizione", ComboBox5Ditta, MyDitta)
+                            If CheckBBot5Utente.CheckState = CheckState.Checked Then
+                                ComboBox5Ditta.Text = ""
+                            End If
                             ComboBox5Pro.Text = AddItemsCMB("select * from Tab_Controllo order by Descrizione", ComboBox5Pro, MyProcedura)
                             LabelCompoNome.Text = e.Node.Parent.Text.ToString
                             LabelBot5Nome.Text = TBBot5Nome.Text
@@ -330,6 +333,9 @@ Partial Public Class Archivio
                                 .Dock = DockStyle.Fill
                             End With
                             ComboBox5Ditta.Text = AddItemsCMB("select * from Tab_Ditte order by Descrizione", ComboBox5Ditta, MyDitta)
+                            If CheckBBot5Utente.CheckState = CheckState.Checked Then
+                                ComboBox5Ditta.Text = ""
+                            End If
                             LabelCompoNome.Text = e.Node.Parent.Text.ToString
                             LabelBot5Nome.Text = TBBot5Nome.Text
                             LabelBot6Nome.Text = TBBot5Nome.Text
