@@ -299,6 +299,7 @@ Partial Public Class Archivio
 
                         ' Dictionary.Add throws if the same key comes twice.
                         CMBItem.Add(dr11("PrimaryKey").ToString, dr11("Titolo").ToString)
+                        dr12.Close()
                     End If
                 End While
             End If
@@ -369,6 +370,7 @@ Partial Public Class Archivio
                     Else
 
                         CMBItem.Add(dr11("IDTabBot").ToString, dr11("Titolo").ToString)
+                        dr12.Close()
 
                     End If
 
@@ -435,7 +437,7 @@ Partial Public Class Archivio
 
         If ListView6Req.SelectedItems.Count <> 0 Then
             Dim ItemIndex As Integer = Val(ListView6Req.SelectedItems(0).Name)
-            Dim strCom As String = "select * from Tab_Con_RP where IDTabBot = " & NodeIndex & "and KeyID = " & ItemIndex
+            Dim strCom As String = "select * from Tab_Con_RP where IDTabBot = " & NodeIndex & " and KeyID = " & ItemIndex
 
             RemovedaTabCon_ANRP(strCom)
 
@@ -452,7 +454,7 @@ Partial Public Class Archivio
 
         If ListView6An.SelectedItems.Count <> 0 Then
             Dim ItemIndex As Integer = Val(ListView6An.SelectedItems(0).Name)
-            Dim strCom As String = "select * from Tab_Con_AN where IDTabBot = " & NodeIndex & "and KeyID = " & ItemIndex
+            Dim strCom As String = "select * from Tab_Con_AN where IDTabBot = " & NodeIndex & " and KeyID = " & ItemIndex
 
             RemovedaTabCon_ANRP(strCom)
 
@@ -476,7 +478,7 @@ Partial Public Class Archivio
             For i = 0 To (opzione - 1)
                 Dim ItemIndex As Integer = Val(ListView6Req.Items(i).Name)
                 myFl = ListView6Req.Items(i).Checked
-                strCom = "select * from Tab_Con_RP where IDTabBot = " & NodeIndex & "and KeyID = " & ItemIndex
+                strCom = "select * from Tab_Con_RP where IDTabBot = " & NodeIndex & " and KeyID = " & ItemIndex
 
                 ChangeChechReq(strCom, myFl)
 
