@@ -56,14 +56,14 @@ Partial Public Class Archivio
                 Else
                     ' In batch copies a duplicate subsystem gets no message, so checking many
                     ' items does not open one box each.
+                    NodSub = getNodeByVal(NodX_OP, id_idsubsistema & " IDSub")
                     If Not flcopyMul Then
-                        NodSub = getNodeByVal(NodX_OP, id_idsubsistema & " IDSub")
                         MsgBox("Subsistema già inserito", MsgBoxStyle.Information)
                     End If
                 End If
                 'inserimento multiplo
                 If flcopyMul Then
-                    AddCompoMul(NodSub, id_subsistema)
+                    AddCompoMul(NodSub, id_idsubsistema)
                 End If
             Case "Subsistemi"
                 NodPadreSub = NodPadre
@@ -93,9 +93,8 @@ Partial Public Class Archivio
                 Else
                     If Not fl_addcompo Then
                         MsgBox("Subsistema già inserito", MsgBoxStyle.Information)
-                    Else
-                        NodSub = getNodeByVal(NodX_OP, id_idsubsistema & " IDSub")
                     End If
+                    NodSub = getNodeByVal(NodX_OP, id_idsubsistema & " IDSub")
                 End If
                 If Not flcopyMul Then
                     If AddCompo(id_idsubsistema, id_compo) Then
@@ -153,9 +152,8 @@ Partial Public Class Archivio
                 Else
                     If Not fl_addscheda Then
                         MsgBox("Componente già inserito", MsgBoxStyle.Information)
-                    Else
-                        NodComp = getNodeByVal(NodSub, id_idcompo & " IDComp")
                     End If
+                    NodComp = getNodeByVal(NodSub, id_idcompo & " IDComp")
                 End If
                 If ControlloChiave(TVArchivio) Then
                     MsgBox("Sono stati inseriti già 20 elementi!", MsgBoxStyle.Exclamation, "Attenzione")
@@ -354,6 +352,7 @@ Partial Public Class Archivio
         With RdrArc
             ' If the archive subsystem has no components, nothing is added.
             If Not .HasRows Then
+                .Close()
                 Exit Sub
             End If
             While .Read
@@ -363,7 +362,7 @@ Partial Public Class Archivio
                 ' An exception skips only the current component, and the loop goes on with the
                 ' next one.
                 Try
-                    CompoBS.Filter = "IDSubsistema = '" & idsub & "' And nomecomponente = '" & .Item("nomecomponente") & "'"
+                    CompoBS.Filter = "IDSubsistema = '" & idsub & "' And nomecomponente = '" & Replace(.Item("nomecomponente").ToString, "'", "''") & "'"
                     CompoTable.DefaultView.RowFilter = CompoBS.Filter
                     If CompoTable.DefaultView.Count = 0 Then
                         Dim rowCompo As DataRow = CompoTable.Rows.Add()
