@@ -69,8 +69,7 @@ Partial Public Class Archivio
         'AGGIORNO DATABASE      '
         '
         Try
-            ' Errors from the save are swallowed, so a failed delete leaves the rows in the
-            ' database with no message.
+            ' Errors from the save reach the caller.
             Me.Validate()
             TabBindSrc_TB.EndEdit()
             TabAdap_TB.Update(TabTable_TB)
@@ -79,6 +78,7 @@ Partial Public Class Archivio
             TabTable_TB.Dispose()
             TabBindSrc_TB.Dispose()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -121,6 +121,7 @@ Partial Public Class Archivio
             TabTable_TB.Dispose()
             TabBindSrc_TB.Dispose()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -159,6 +160,7 @@ Partial Public Class Archivio
             TabTable_CM.Dispose()
             TabBindSrc_CM.Dispose()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -177,8 +179,9 @@ Partial Public Class Archivio
             .Fill(TabTable_CM)
             TabBindSrc_CM.DataSource = TabTable_CM
         End With
-        ' On an empty table Compute returns DBNull, and the conversion to Integer throws.
-        Max = TabTable_CM.Compute("MAX(" & col & ")", "")
+        ' On an empty table Compute returns DBNull, and 0 is returned.
+        Dim MaxVal As Object = TabTable_CM.Compute("MAX(" & col & ")", "")
+        If Not IsDBNull(MaxVal) Then Max = MaxVal
         '
         'DISPOSE      '
         '
@@ -232,7 +235,7 @@ Partial Public Class Archivio
     ''' <summary>
     ''' Validate commits the edit in the focused control, and EndEdit commits the current row of
     ''' each binding source before saving. Each table is saved in its own Try, so one failure does
-    ''' not stop the rest. Only Compo and Schede failures are shown.
+    ''' not stop the rest. Each failure is shown with the table's name.
     ''' </summary>
     Private Sub AggiornaDataBase()
         Me.Validate()
@@ -242,6 +245,7 @@ Partial Public Class Archivio
             SubsisBS.EndEdit()
             SubsisDA.Update(SubsisTable)
         Catch ex As Exception
+            MsgBox(ex.Message & " Subsis")
         End Try
 
         Try
@@ -261,13 +265,19 @@ Partial Public Class Archivio
         Try
             CompoDesBS.EndEdit()
             CompoDesDA.Update(CompoDesTable)
+        Catch ex As NullReferenceException
+            ' nessun componente o scheda aperto: non c'è nulla da salvare
         Catch ex As Exception
+            MsgBox(ex.Message & " CompoDes")
         End Try
 
         Try
             TabBottoniBS.EndEdit()
             TabBottoniDA.Update(TabBottoniTable)
+        Catch ex As NullReferenceException
+            ' nessun componente o scheda aperto: non c'è nulla da salvare
         Catch ex As Exception
+            MsgBox(ex.Message & " TabBottoni")
         End Try
     End Sub
 
@@ -285,6 +295,7 @@ Partial Public Class Archivio
         frmReq.ShowDialog()
         frmReq.WindowState = FormWindowState.Normal
         MyConn = pconn
+        frmReq.Dispose()
     End Sub
     Private Sub TSPAddSub_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPAddSub.Click
         ' The flag tells InserisciNuovoElementoTVArchivio what kind of entry to add. It is reset
@@ -389,6 +400,9 @@ Partial Public Class Archivio
     ''' the id of an existing row, or myArray(0) throws.
     ''' </summary>
     Private Sub TSPSu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPSu.Click
+        If GbNodeArc Is Nothing Then
+            Exit Sub
+        End If
         Dim ctrlsuccessivo As TreeNode = GbNodeArc.PrevNode
         If ctrlsuccessivo Is Nothing Then
             Exit Sub
@@ -477,6 +491,9 @@ Partial Public Class Archivio
         End With
     End Sub
     Private Sub TSPGiu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSPGiu.Click
+        If GbNodeArc Is Nothing Then
+            Exit Sub
+        End If
         Dim ctrlsuccessivo As TreeNode = GbNodeArc.NextNode
         If ctrlsuccessivo Is Nothing Then
             Exit Sub
