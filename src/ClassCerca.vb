@@ -5,6 +5,7 @@ Public Class ClassCerca
     Public Sub Main()
         Dim mfrmCerca As New frmCerca
         mfrmCerca.ShowDialog()
+        mfrmCerca.Dispose()
     End Sub
     ''' <summary>
     ''' These properties only read and write their backing fields, with no checks.
