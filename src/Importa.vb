@@ -134,6 +134,7 @@ Module Importa
                 For i As Integer = 0 To matches.Length - 1
                     matches(i).Item("IDInserimento") = IDSubsistema
                 Next
+                pdataadapter.Update(ptable)
                 'qui carico i componenti
                 ImportaComponenti(precord.Item("IdCorpoOpera"), IDFabb, IDSubsistema)
             Catch ex As Exception
@@ -192,6 +193,7 @@ Module Importa
                 For i As Integer = 0 To matches.Length - 1
                     matches(i).Item("IDInserimento") = IDCompo
                 Next
+                pdataadapter.Update(ptable)
                 'qui carico i requisiti
                 ImportaRequisiti(precord.Item("IdUnitaTecnologica"), IDFab_C, IDCompo)
                 'qui carico le schede
@@ -261,6 +263,7 @@ Module Importa
                 For i As Integer = 0 To matches.Length - 1
                     matches(i).Item("IDInserimento") = IDSchede
                 Next
+                pdataadapter.Update(ptable)
                 'qui carico le Anomalie
                 ImportaAnomalie(precord.Item("IdElementoManutenibile"), IDSchede)
                 'qui carico i controlli
@@ -363,7 +366,14 @@ Module Importa
         pbsource.DataSource = ptable
 
         With rdrAnomalie
-            If .HasRows = False Then Exit Sub
+            If .HasRows = False Then
+                .Close()
+                pdataadapter.Dispose()
+                pComBuild.Dispose()
+                ptable.Dispose()
+                pbsource.Dispose()
+                Exit Sub
+            End If
             While .Read
                 Dim Nomeanom As String = Replace(!Titolo, "€", "")
                 Dim DesAnomalie As String = Replace(!Descrizione, "€", "")
@@ -568,6 +578,7 @@ Module Importa
             risultato = IDComp
         End With
 pippo:
+        rdrControlli.Close()
         Return risultato
     End Function
 
@@ -632,6 +643,7 @@ pippo:
             risultato = IDComp
         End With
 pippo:
+        rdrControlli.Close()
         Return risultato
     End Function
 
@@ -685,6 +697,7 @@ pippo:
             risultato = IDComp
         End With
 pippo:
+        rdrControlli.Close()
         Return risultato
     End Function
 
