@@ -246,11 +246,11 @@ Partial Public Class Indice
 
             ' Runs only after all three tables have been renumbered in memory, so the save covers
             ' subsystems, components and schede together. Any exception in this method is
-            ' swallowed.
+            ' reported to the user.
             AggiornaDataBase()
 
         Catch ex As Exception
-
+            MsgBox("Errore durante l'aggiornamento di IDInserimento: " & ex.Message, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Attenzione")
         End Try
 
     End Sub
