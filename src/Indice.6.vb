@@ -47,8 +47,8 @@ Partial Public Class Indice
     ''' <summary>
     ''' Saves all six tables. Validate commits the focused control's pending edit, and each EndEdit
     ''' pushes bound edits into the current row; without these steps Update would miss the last
-    ''' change. Each table has its own Try, so one failure does not stop the later updates. Only the
-    ''' Compo and Schede failures are shown, and the others pass without notice. ApriDatabase runs
+    ''' change. Each table has its own Try, so one failure does not stop the later updates. Every
+    ''' failure is shown with the name of its table. ApriDatabase runs
     ''' only after all six attempts.
     ''' </summary>
     Private Sub AggiornaDataBase()
@@ -57,13 +57,13 @@ Partial Public Class Indice
             OperaBS.EndEdit()
             OperaDA.Update(OperaTable)
         Catch ex As Exception
-
+            MsgBox(ex.Message & " Opera")
         End Try
         Try
             SubsisBS.EndEdit()
             SubsisDA.Update(SubsisTable)
         Catch ex As Exception
-
+            MsgBox(ex.Message & " Subsis")
         End Try
         Try
             CompoBS.EndEdit()
@@ -80,14 +80,18 @@ Partial Public Class Indice
         Try
             CompoDesBS.EndEdit()
             CompoDesDA.Update(CompoDesTable)
+        Catch ex As NullReferenceException
+            ' nessun componente o scheda aperto: non c'è nulla da salvare
         Catch ex As Exception
-
+            MsgBox(ex.Message & " CompoDes")
         End Try
         Try
             TabBottoniBS.EndEdit()
             TabBottoniDA.Update(TabBottoniTable)
+        Catch ex As NullReferenceException
+            ' nessun componente o scheda aperto: non c'è nulla da salvare
         Catch ex As Exception
-
+            MsgBox(ex.Message & " TabBottoni")
         End Try
 
         ApriDatabase()
@@ -147,12 +151,12 @@ Partial Public Class Indice
     End Sub
     ''' <summary>
     ''' Swaps IDInserimento between the selected row and the row of its previous sibling, so the
-    ''' saved order follows the tree. GbNodePro must not be Nothing. MoveNodeUp moves
+    ''' saved order follows the tree. Nothing happens when GbNodePro is Nothing. MoveNodeUp moves
     ''' TVIndice.SelectedNode, not GbNodePro, so the two must be the same node. If the tag is none
     ''' of the three kinds, nothing moves but the tables are still saved.
     ''' </summary>
     Private Sub TSPSu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSPSu.Click
-        If Not GbNodePro.PrevNode Is Nothing Then
+        If Not GbNodePro Is Nothing AndAlso Not GbNodePro.PrevNode Is Nothing Then
             Dim dp, dn As DataRow()
             Dim k As Object = GbNodePro.Tag
             If k = "Subsistemi" Then
@@ -235,7 +239,7 @@ Partial Public Class Indice
     ''' Mirror of TSPSu_Click, swapping with the next sibling. The same preconditions apply.
     ''' </summary>
     Private Sub TSPGiu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSPGiu.Click
-        If Not GbNodePro.NextNode Is Nothing Then
+        If Not GbNodePro Is Nothing AndAlso Not GbNodePro.NextNode Is Nothing Then
 
             Dim dp, dn As DataRow()
             Dim k As Object = GbNodePro.Tag
