@@ -60,7 +60,7 @@ Partial Public Class Indice
                 End If
             Case "Subsistemi"
                 NodX_SB = NodX_DesPro
-                id_subsistema = Replace(NodX_DesPro.Text, "'", "''") 'Senno da errore nella stringa successiva
+                id_subsistema = NodX_DesPro.Text
                 If fl_addcompo = True Then
                     id_compo = "- Nuovo Componente -"
                     id_idmodello = 8
@@ -108,7 +108,7 @@ Partial Public Class Indice
             Case "Componenti"
                 NodX_SB = NodX_DesPro.Parent
                 NodX_CO = NodX_DesPro
-                id_subsistema = Replace(NodX_SB.Text, "'", "''")
+                id_subsistema = NodX_SB.Text
                 id_compo = Replace(NodX_CO.Text, "'", "''")
                 id_idmodello = AssegnaIDModello(id_compo)
                 If fl_addscheda = True Then
@@ -175,7 +175,7 @@ Partial Public Class Indice
                 NodX_SB = NodX_DesPro.Parent.Parent
                 NodX_CO = NodX_DesPro.Parent
                 NodX_SC = NodX_DesPro
-                id_subsistema = Replace(NodX_SB.Text, "'", "''")
+                id_subsistema = NodX_SB.Text
                 id_compo = Replace(NodX_CO.Text, "'", "''")
                 id_scheda = Replace(NodX_SC.Text, "'", "''")
                 id_idmodello = AssegnaIDModello(id_compo)
@@ -272,6 +272,8 @@ Partial Public Class Indice
             ' The imported subsystem goes under the first root node and always uses image 3.
             NodX_SB = TVIndice.Nodes(0).Nodes.Add(id_idsubsistema & " IDSub", id_subsistema, 3, 3)
             NodX_SB.Tag = "Subsistemi"
+        Else
+            NodX_SB = getNodeByVal(TVIndice.Nodes(0), id_idsubsistema & " IDSub")
         End If
         Dim NumCDSC As Integer
         For NumCDSC = 1 To MaxNumCompo
@@ -289,6 +291,8 @@ Partial Public Class Indice
                     NodX_CO = NodX_SB.Nodes.Add(id_idcompo & " IDComp", id_compo, 4, 4)
                     NodX_CO.Tag = "Componenti"
                     NodX_SB.Expand()
+                Else
+                    NodX_CO = getNodeByVal(NodX_SB, id_idcompo & " IDComp")
                 End If
                 Dim NumCDSS As Integer
                 Dim sqlsch As String
