@@ -64,7 +64,7 @@ Public Class frmGenerale
         ' this string marks an empty date.
         If TBCos.Text = "  /  /" Then
             ' la data viene lasciata vuota quindi viene aggiornata con DBNull.Value
-            Dim FabbriRow As DataRow() = FabbriTable.Select("IDFabbricato = " & 1)
+            Dim FabbriRow As DataRow() = RigaCorrente()
             For Each row As DataRow In FabbriRow
                 row("datacostru") = DBNull.Value
             Next
@@ -72,7 +72,7 @@ Public Class frmGenerale
 
         If TBRis.Text = "  /  /" Then
             ' la data viene lasciata vuota quindi viene aggiornata con DBNull.Value
-            Dim FabbriRow As DataRow() = FabbriTable.Select("IDFabbricato = " & 1)
+            Dim FabbriRow As DataRow() = RigaCorrente()
             For Each row As DataRow In FabbriRow
                 row("dataristru") = DBNull.Value
             Next
@@ -89,6 +89,12 @@ Public Class frmGenerale
             MsgBox(f_ex.Message)
         End Try
     End Sub
+
+    Private Function RigaCorrente() As DataRow()
+        Dim drv As DataRowView = TryCast(FabbriBS.Current, DataRowView)
+        If drv Is Nothing Then Return New DataRow() {}
+        Return New DataRow() {drv.Row}
+    End Function
 
     Private Sub frmGenerale_Closed(sender As Object, e As EventArgs) Handles Me.Closed
         AggiornaDataBase()
@@ -116,8 +122,8 @@ Public Class frmGenerale
     End Sub
 
     Private Sub TBCos_MouseClick(sender As Object, e As MouseEventArgs) Handles TBCos.MouseClick
-        ' Create the ToolTip and associate with the Form container.
-        Dim toolTip1 As New ToolTip()
+        ' One ToolTip per box, made at the first click and kept for the next ones.
+        Static toolTip1 As New ToolTip()
 
         toolTip1.AutoPopDelay = 5000
         toolTip1.InitialDelay = 100
@@ -129,8 +135,8 @@ Public Class frmGenerale
     End Sub
 
     Private Sub TBRis_MouseClick(sender As Object, e As MouseEventArgs) Handles TBRis.MouseClick
-        ' Create the ToolTip and associate with the Form container.
-        Dim toolTip1 As New ToolTip()
+        ' One ToolTip per box, made at the first click and kept for the next ones.
+        Static toolTip1 As New ToolTip()
 
         toolTip1.AutoPopDelay = 5000
         toolTip1.InitialDelay = 100
@@ -147,7 +153,7 @@ Public Class frmGenerale
     Private Sub TBCos_LostFocus(sender As Object, e As EventArgs) Handles TBCos.LostFocus
         If TBCos.Text = "  /  /" Then
             ' la data viene lasciata vuota quindi viene aggiornata con DBNull.Value
-            Dim FabbriRow As DataRow() = FabbriTable.Select("IDFabbricato = " & 1)
+            Dim FabbriRow As DataRow() = RigaCorrente()
             For Each row As DataRow In FabbriRow
                 row("datacostru") = DBNull.Value
             Next
@@ -157,7 +163,7 @@ Public Class frmGenerale
     Private Sub TBRis_LostFocus(sender As Object, e As EventArgs) Handles TBRis.LostFocus
         If TBRis.Text = "  /  /" Then
             ' la data viene lasciata vuota quindi viene aggiornata con DBNull.Value
-            Dim FabbriRow As DataRow() = FabbriTable.Select("IDFabbricato = " & 1)
+            Dim FabbriRow As DataRow() = RigaCorrente()
             For Each row As DataRow In FabbriRow
                 row("dataristru") = DBNull.Value
             Next
