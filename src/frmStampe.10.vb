@@ -80,7 +80,7 @@ Partial Public Class frmStampe
                 ' This flag is checked after every row, so a stop request takes effect within one
                 ' row. When Com_Esci_C is True the method returns at once, and the rows already
                 ' written stay in the print tables.
-                If Com_Esci_C = True Then Exit Sub
+                If Com_Esci_C = True Then RdS.Close() : RdI.Close() : Exit Sub
                 Dim COMPO As String = "select * from Componenti where IDSubsistema = ? and fl_st=true order by idinserimento"  'createcommand
                 Dim cCOMPO As New OleDbCommand(COMPO, pconn)
                 cCOMPO.Parameters.AddWithValue("@IDSubsistema", RdS!IDSubsistema)
@@ -194,6 +194,7 @@ Partial Public Class frmStampe
                             End If
                         End While
                         RdSchede.Close()
+                        Dim RdKproc As OleDbDataReader = Nothing
                         ' This Try wraps the whole detail pass for one component. An error outside
                         ' the per-row Try blocks skips the remaining cards of that component, and
                         ' the loop moves on to the next component.
@@ -208,7 +209,7 @@ Partial Public Class frmStampe
                                 Dim strKProc As String = "select * from Tab_Bottoni where IDBottoni='B_isdi' and IDSchede = ? order by IDSchede"
                                 Dim cKproc As New OleDbCommand(strKProc, pconn)
                                 cKproc.Parameters.AddWithValue("@IDSchede", RdSchede!idschede)
-                                Dim RdKproc As OleDbDataReader = cKproc.ExecuteReader
+                                RdKproc = cKproc.ExecuteReader
                                 While RdKproc.Read
                                     ' Procedura is used directly as an index into tipo_proc, so it
                                     ' must be 0 to 3. Any other value raises an error, and the
@@ -677,6 +678,8 @@ Partial Public Class frmStampe
                             RdSchede.Close()
                         Catch ex As Exception
                             MsgBox(ex.Message)
+                            RdSchede.Close()
+                            If RdKproc IsNot Nothing Then RdKproc.Close()
                         End Try
                     End While
                 End If
