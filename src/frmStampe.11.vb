@@ -72,7 +72,7 @@ Partial Public Class frmStampe
                 ' Com_Esci_C is tested after every insert. Jumping to Fine0 ends the whole method,
                 ' because nothing follows the label. Deeper levels use Exit Sub, which has the
                 ' same effect.
-                If Com_Esci_C = True Then GoTo Fine0
+                If Com_Esci_C = True Then rs1F.Close() : rsF.Close() : GoTo Fine0
                 '********** END PROGR **********************************
 
                 Comando2 = "select * from Componenti where IDSubsistema = ? and fl_st=true order by idinserimento"
@@ -220,6 +220,7 @@ Partial Public Class frmStampe
                         End While
 
                         rsSch1.Close()
+                        Dim rsBott As OleDbDataReader = Nothing
                         ' This Try covers the whole second sheet pass, not only the inserts. An
                         ' exception raised outside an insert's own Try lands here. The remaining
                         ' sheets of the current component are then skipped, and the loop moves on
@@ -334,6 +335,7 @@ Partial Public Class frmStampe
                                     Dim cmd11 As New OleDbCommand(Comando1, pconn)
                                     cmd11.Parameters.AddWithValue("@IDSchede", rsSch1.Item("idschede"))
                                     Dim rs11 As OleDbDataReader = cmd11.ExecuteReader()
+                                    rsBott = rs11
 
                                     While rs11.Read
 
@@ -455,6 +457,7 @@ Partial Public Class frmStampe
                                     Dim cmd11 As New OleDbCommand(Comando1, pconn)
                                     cmd11.Parameters.AddWithValue("@IDSchede", rsSch1.Item("idschede"))
                                     Dim rs11 As OleDbDataReader = cmd11.ExecuteReader()
+                                    rsBott = rs11
 
                                     While rs11.Read
 
@@ -566,6 +569,7 @@ Partial Public Class frmStampe
                                         Dim cmd11 As New OleDbCommand(Comando1, pconn)
                                         cmd11.Parameters.AddWithValue("@IDSchede", rsSch1.Item("idschede"))
                                         Dim rs11 As OleDbDataReader = cmd11.ExecuteReader()
+                                        rsBott = rs11
                                         While rs11.Read
 
                                             Lista_Nome3 = rs11("Codice")
@@ -657,6 +661,7 @@ Partial Public Class frmStampe
                                         Dim cmd11 As New OleDbCommand(Comando1, pconn)
                                         cmd11.Parameters.AddWithValue("@IDSchede", rsSch1.Item("idschede"))
                                         Dim rs11 As OleDbDataReader = cmd11.ExecuteReader()
+                                        rsBott = rs11
                                         While rs11.Read
 
                                             Lista_Nome3 = rs11("Codice")
@@ -750,6 +755,8 @@ Partial Public Class frmStampe
 
                         Catch ex As Exception
                             MsgBox(ex.Message)
+                            If rsBott IsNot Nothing AndAlso Not rsBott.IsClosed Then rsBott.Close()
+                            If Not rsSch1.IsClosed Then rsSch1.Close()
                         End Try
                     End While
                 End If
