@@ -630,7 +630,8 @@ Partial Public Class frmStampe
                             dsc.Close()
                         Catch ex As Exception
                             MsgBox(ex.Message)
-
+                            If dsao IsNot Nothing AndAlso Not dsao.IsClosed Then dsao.Close()
+                            If dsc IsNot Nothing AndAlso Not dsc.IsClosed Then dsc.Close()
                         End Try
                     Loop
                 End If
@@ -646,6 +647,11 @@ Partial Public Class frmStampe
 ' Cancel lands here. The print tables then hold whatever was written up to the last row before
 ' cancel.
 ToolEnd:
+        If dsao IsNot Nothing AndAlso Not dsao.IsClosed Then dsao.Close()
+        If dsc IsNot Nothing AndAlso Not dsc.IsClosed Then dsc.Close()
+        If dc IsNot Nothing AndAlso Not dc.IsClosed Then dc.Close()
+        If dss IsNot Nothing AndAlso Not dss.IsClosed Then dss.Close()
+        If ds IsNot Nothing AndAlso Not ds.IsClosed Then ds.Close()
     End Sub
 
 #End Region
