@@ -360,8 +360,8 @@ Partial Public Class frmStampe
                                 Loop
                                 my_dr_findkey.Close()
                             Loop
-                            my_dr1.Close()
                         End If
+                        my_dr1.Close()
 
                     Loop
                     my_dr.Close()
@@ -371,7 +371,7 @@ Partial Public Class frmStampe
                 'la selezione delle voci viene fatta per codice, così che occorra una sola copia 
                 'anche se è legata a più voci con lo stesso codice
 
-                Dim findall As String = "select * from Stampa_RP_Schede order by Codice"
+                Dim findall As String = "select * from Stampa_RP_Schede order by Codice, KeyID"
                 'Create a DataAdapter to handle the query 
                 Dim dad11 As OleDbDataAdapter = New OleDbDataAdapter(findall, pconn)
                 Dim dad1_com As OleDbCommandBuilder = New OleDbCommandBuilder(dad11)
@@ -479,8 +479,8 @@ Partial Public Class frmStampe
                         Loop
                         my_dr_findkey.Close()
                     Loop
-                    my_dr.Close()
                 End If
+                my_dr.Close()
 
                 my_dr = Nothing
 
