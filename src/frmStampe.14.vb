@@ -9,7 +9,7 @@ Partial Public Class frmStampe
 		' The text is built at hover time, so it shows the current file name. If nome_gen was
 		' never set, only the "Apri: " prefix appears. The tooltip shows after 0.5 s, stays 5 s,
 		' and also appears when the form is inactive.
-		Dim toolTip1 As New ToolTip With {
+		Static toolTip1 As New ToolTip With {
 			.AutoPopDelay = 5000,
 			.InitialDelay = 500,
 			.ReshowDelay = 0,
@@ -174,6 +174,7 @@ Partial Public Class frmStampe
 			Dim selFont As New Font(e.Font.Name, e.Font.Size, FontStyle.Bold)
 			e.Graphics.FillRectangle(focusBrush, rect)
 			e.Graphics.DrawString(tp.Text, selFont, textBrush, rect, sf)
+			selFont.Dispose()
 		Else
 			e.Graphics.FillRectangle(textBrush, rect)
 			e.Graphics.DrawString(tp.Text, e.Font, focusBrush, rect, sf)
@@ -198,6 +199,7 @@ Partial Public Class frmStampe
 		If Convert.ToBoolean((e.State And DrawItemState.Selected)) Then
 			Dim selFont As New Font(e.Font.Name, e.Font.Size, FontStyle.Bold)
 			e.Graphics.DrawString(tp.Text, selFont, textBrush, rect, sf)
+			selFont.Dispose()
 		Else
 			e.Graphics.DrawString(tp.Text, e.Font, focusBrush, rect, sf)
 		End If
@@ -233,17 +235,19 @@ Partial Public Class frmStampe
 	Private Sub Lab_InStampa_MouseHover(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Lab_InStampa.MouseHover
 		' The hand cursor and tooltip only appear for a single combined output with neither
 		' preview nor PDF. That is the case where one _tot.RTF file exists to open.
+		Static toolTip1 As New ToolTip With {
+			.AutoPopDelay = 5000,
+			.InitialDelay = 500,
+			.ReshowDelay = 0,
+			.UseAnimation = False,
+			.ShowAlways = True
+		}
 		If Check_unico.Checked = True And Check_preview.Checked = False And Check_pdf.Checked = False Then
 			Lab_InStampa.Cursor = Cursors.Hand
-			Dim toolTip1 As New ToolTip With {
-				.AutoPopDelay = 5000,
-				.InitialDelay = 500,
-				.ReshowDelay = 0,
-				.UseAnimation = False,
-				.ShowAlways = True
-			}
 			' Set up the ToolTip text for the object.
 			toolTip1.SetToolTip(Lab_InStampa, "Apri: " + MyPath + Opera_Stampa + "_tot.RTF")
+		Else
+			toolTip1.SetToolTip(Lab_InStampa, "")
 		End If
 
 	End Sub
