@@ -112,6 +112,8 @@ Partial Public Class frmStampe
 
 
         If DeltaCosti < 0 Then
+            ProgressBarStampe.Visible = False
+            Lab_InStampa.Text = vbNullString
             MessageBox.Show("La Data finale deve essere maggiore di quella iniziale!", "MaintPro - Errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             DTP_DF.Value = Date.Today
             Exit Sub
@@ -231,7 +233,7 @@ Partial Public Class frmStampe
         End If
 
         If Not Com_Esci_C Then
-            If Ck_av.Checked Then
+            If Ck_av.Checked And flstampa_CDS Then
                 cmd_av_Click()
             End If
         End If
