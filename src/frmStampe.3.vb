@@ -211,8 +211,10 @@ Partial Public Class frmStampe
                                             If Txt_pagina <> "bot4" Then
                                                 If contatore_B < 10 Then
                                                     Num_Ancoraggio = Sigla_Bot & "-00" & contatore_B
-                                                ElseIf 10 <= contatore_B < 100 Then
+                                                ElseIf contatore_B < 100 Then
                                                     Num_Ancoraggio = Sigla_Bot & "-0" & contatore_B
+                                                Else
+                                                    Num_Ancoraggio = Sigla_Bot & "-" & contatore_B
                                                 End If
 
                                                 STcmd.CommandText = "UPDATE Des_componenti SET Codice = '" & Num_Ancoraggio & "' WHERE PrimaryKey=" & IDKey & ";"
@@ -221,8 +223,8 @@ Partial Public Class frmStampe
 
                                         End While
 
-                                        rec_p.Close()
                                     End If
+                                    rec_p.Close()
 
                                 Next
 
@@ -294,8 +296,10 @@ Partial Public Class frmStampe
 
                                                     If contatore_B < 10 Then
                                                         Num_Ancoraggio = Sigla & "-00" & contatore_B
-                                                    ElseIf 10 <= contatore_B < 100 Then
+                                                    ElseIf contatore_B < 100 Then
                                                         Num_Ancoraggio = Sigla & "-0" & contatore_B
+                                                    Else
+                                                        Num_Ancoraggio = Sigla & "-" & contatore_B
                                                     End If
 
                                                     ' Checked before each Tab_Bottoni update. When set,
@@ -313,13 +317,13 @@ Partial Public Class frmStampe
                                         Next
                                     End While
 
-                                    rec_s.Close()
                                 End If
+                                rec_s.Close()
 
                             End While
-                            rec_c.Close()
 
                         End If
+                        rec_c.Close()
 
                         ' This must run after the component loop, because only that loop fills the
                         ' scratch table for ID_subsistema.
@@ -383,8 +387,10 @@ Errore:     ' This is how to trap a run-time error
                     ' Req 7 gives Re-007 and Req 10 gives Re-010.
                     If Req < 10 Then
                         Sigla = "Re-00" & Req
-                    ElseIf Req >= 10 Then
+                    ElseIf Req < 100 Then
                         Sigla = "Re-0" & Req
+                    Else
+                        Sigla = "Re-" & Req
                     End If
 
                     ' KeyID holds the Des_componenti PrimaryKey, so the code goes back onto the
@@ -442,10 +448,12 @@ Errore:     ' This is how to trap a run-time error
         Lab_gen.Text = MyLeft(Nomefile, 3) & " ... \" & Opera_Stampa & "_gen.RTF"
         Lab_gen.Visible = True
 
+        OggettoRTFTag = Nothing
+
         Exit Sub
 Errore:
         ' Every error in this routine ends here, not only a locked file.
-        MsgBox(Err.ToString & " Chiudere il file RTF prima di rigenerarlo!", MsgBoxStyle.Critical)
+        MsgBox(Err.Description & " Chiudere il file RTF prima di rigenerarlo!", MsgBoxStyle.Critical)
 
     End Sub
 
