@@ -422,8 +422,8 @@ Errore: ' Handle exceptions.
                                             ' nscheda gives nr_igu = 6, and template rows 2 to 5
                                             ' are not emitted again for this record.
                                             If subsistema_r = precs_r Then nr_igu = 4
-                                            If compo_r = precc_r Then nr_igu = 6
-                                            If scheda_r = precsc_r Then nr_igu = 7
+                                            If subsistema_r = precs_r And compo_r = precc_r Then nr_igu = 6
+                                            If subsistema_r = precs_r And compo_r = precc_r And scheda_r = precsc_r Then nr_igu = 7
 
                                         Case "pp"
                                             If Class_req = precl_r Then
