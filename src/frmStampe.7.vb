@@ -82,7 +82,11 @@ Partial Public Class frmStampe
                 End Try
                 ' The cancel flag is read after each row. Exiting here leaves the rows already
                 ' inserted in the tables.
-                If Com_Esci_C = True Then Exit Sub
+                If Com_Esci_C = True Then
+                    dtrSub.Close()
+                    dtrFabb.Close()
+                    Exit Sub
+                End If
 
                 ' First pass over the components writes one header row per component, so all of a
                 ' subsystem's component rows come before any of its card rows.
@@ -130,8 +134,8 @@ Partial Public Class frmStampe
                         End Try
                         If Com_Esci_C = True Then Exit Sub
                     Loop
-                    dtrCompo.Close()
                 End If
+                dtrCompo.Close()
                 ' Second pass over the same components, with the same query and parameter. It
                 ' writes the card rows after every component header of this subsystem.
                 Dim cmd4 As New OleDbCommand(sql2, pconn)
@@ -506,8 +510,8 @@ Partial Public Class frmStampe
                         ' next component's cards are queried.
                         dtrsch.Close()
                     Loop
-                    dtrCompo.Close()
                 End If
+                dtrCompo.Close()
             Loop
             dtrSub.Close()
         Loop
