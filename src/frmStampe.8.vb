@@ -88,8 +88,8 @@ Partial Public Class frmStampe
                                         DescrizioneT = ReadT("Descrizione")
                                     End If
                                 End While
-                                ReadT.Close()
                             End If
+                            ReadT.Close()
 
                             str_tb = "select * from Tab_Bottoni where IDBottoni='B_cont' and IDSchede = ? order by IDSchede, Titolo"
                             Dim Tb As OleDbCommand = New OleDbCommand(str_tb, pconn)
@@ -220,7 +220,7 @@ Partial Public Class frmStampe
                                     ' The stop flag is polled once per control row, after the
                                     ' insert attempt. A row that throws in the lookups above jumps
                                     ' to the outer Catch and skips this check.
-                                    If Com_Esci_C Then : Exit Sub : End If
+                                    If Com_Esci_C Then : Readtb.Close() : readcm.Close() : Readsh.Close() : ReadCO.Close() : ReadSC.Close() : Exit Sub : End If
                                 Catch ex As Exception
                                     MsgBox(ex.Message)
                                 End Try
@@ -229,8 +229,8 @@ Partial Public Class frmStampe
                         End While
                         readcm.Close()
                     End While
-                    Readsh.Close()
                 End If
+                Readsh.Close()
             End While
             ReadCO.Close()
         End While
@@ -336,7 +336,7 @@ Partial Public Class frmStampe
                                 ' The stop flag is checked after each requirement row, whether or
                                 ' not its insert succeeded, and before that requirement's linked
                                 ' controls are listed.
-                                If Com_Esci_C Then : Exit Sub : End If
+                                If Com_Esci_C Then : ReadSC.Close() : ReadCm.Close() : Readtb.Close() : tr_rdr.Close() : Exit Sub : End If
 
 
                                 ' When this is unchecked, only the requirement rows are written.
@@ -440,22 +440,22 @@ Partial Public Class frmStampe
                                                     Catch ex As Exception
                                                         MsgBox(ex.Message)
                                                     End Try
-                                                    If Com_Esci_C Then : Exit Sub : End If
+                                                    If Com_Esci_C Then : readcm2.Close() : Readsh.Close() : ReadTz.Close() : ReadSC.Close() : ReadCm.Close() : Readtb.Close() : tr_rdr.Close() : Exit Sub : End If
 
                                                 End While
                                                 readcm2.Close()
                                             End While
                                             Readsh.Close()
                                         End While
-                                        ReadTz.Close()
                                     End If
+                                    ReadTz.Close()
 
                                 End If
                             End While
                             ReadSC.Close()
                         End While
-                        ReadCm.Close()
                     End If
+                    ReadCm.Close()
 
                 End While
                 Readtb.Close()
