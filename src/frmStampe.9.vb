@@ -195,14 +195,21 @@ Partial Public Class frmStampe
                                 End Try
                                 ' Cancel is checked after every task row. Rows already inserted
                                 ' stay in Stampa_Temp.
-                                If Com_Esci_C = True Then Exit Sub
+                                If Com_Esci_C = True Then
+                                    Control_Bt.Close()
+                                    Db_SchedePI.Close()
+                                    Compo_PI.Close()
+                                    SottoSiste_PI.Close()
+                                    Imp_PI.Close()
+                                    Exit Sub
+                                End If
                             End While
                             Control_Bt.Close()
                         End While
                         Db_SchedePI.Close()
                     End While
-                    Compo_PI.Close()
                 End If
+                Compo_PI.Close()
             End While
             SottoSiste_PI.Close()
         End While
