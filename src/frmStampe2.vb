@@ -33,6 +33,7 @@ Partial Public Class frmStampe
                 ' DecodeTag may leave the table name empty. Fall back to the table the row was
                 ' called with, so later tags keep it.
                 If Tabella = "" Then Tabella = TabCorr
+                ValueCampo = ""
                 Try
                     For Each appCol As DataColumn In CurrentColumn.Table.Columns
                         ' The column name is upper-cased before the match, so CAMPO is expected in
@@ -120,7 +121,7 @@ Partial Public Class frmStampe
             "#" & Tabella & "#" = Replace(Tag1, " ", "") And CAMPO = "" Then
             If CAMPO = "" Then CAMPO = Tabella
             CAMPO = Estrae_DVT(CAMPO)
-            Appo = SostituisciCR(Appo)
+            Appo = SostituisciCR(CAMPO)
             CAMPO = Appo
             Exit Sub
         End If
@@ -156,10 +157,11 @@ Partial Public Class frmStampe
         End If
         CAMPO = Appo
         Exit Sub
-' Every error resumes at the next statement, so the sub carries on with whatever CAMPO and Appo
-' hold at that point. Error 94 (invalid use of Null) is passed over without a message. Error 3265
+' Every error empties Appo and resumes at the next statement, so the sub carries on with whatever
+' CAMPO holds at that point. Error 94 (invalid use of Null) is passed over without a message. Error 3265
 ' is reported as a wrong field named by the tag.
 errore:
+        Appo = ""
         If Err.Number = 3265 Then
             MsgBox("Attenzione campo " & Tag1 & " non corretto !", MsgBoxStyle.Critical)
             Resume Next
