@@ -98,7 +98,7 @@ Partial Public Class frmStampe
                     Do While .Read = True
                         ' With several matching rows the last one wins. With none the result is
                         ' Nothing.
-                        nome = .Item("descrizione")
+                        nome = IIf(IsDBNull(.Item("descrizione")), Nothing, .Item("descrizione"))
                     Loop
                 End If
 
@@ -321,7 +321,7 @@ Errore:
                     End If
                 ElseIf MyLeft(OpDivTotCamp, 1) = "R" Then   ' è complessa
                     If InStr(OpDivTotCamp, "{") > 0 Then
-                        Stop
+                        If System.Diagnostics.Debugger.IsAttached Then Stop
                     End If
                     If InStr(OpDivTotCamp, ">") > 0 Then    ' potrei togliere per lasciare il campo di tabella
                         OpDivTotCamp = Replace(OpDivTotCamp, ">", "")
@@ -382,7 +382,7 @@ Errore:
             Dim InitImage As Bitmap = Image.FromFile(CAMPO)
             ' The image reaches the RTF through the clipboard, so any clipboard contents are lost.
             Clipboard.Clear()
-            Clipboard.SetImage(Image.FromFile(CAMPO))
+            Clipboard.SetImage(InitImage)
 
             Dim WidthI As Long
             Dim HeightI As Long
@@ -396,6 +396,7 @@ Errore:
                 Case "CELLA"
                     OggettoRTFTag.SostituisciTag_Metafile_ClipB(Tag1, WidthI, HeightI)
             End Select
+            InitImage.Dispose()
         Else
             ' A missing or empty image file blanks the tag instead of leaving it in the report.
             OggettoRTFTag.SostituisciStrTagRigaCorrenteTabella(Tag1, "")
