@@ -478,6 +478,7 @@ SEXIB2:
                         End With
 
                         ComboBox5Ditta.Text = AddItemsCMB("select * from Tab_Ditte order by Descrizione", ComboBox5Ditta, DITTA)
+                        If CheckBBot5Utente.CheckState = CheckState.Checked Then ComboBox5Ditta.Text = ""
                         ComboBox5Pro.Text = AddItemsCMB("select * from Tab_Controllo order by Descrizione", ComboBox5Pro, PROCEDURA)
 
                         '_________________REDEFINIZIONI OGGETTI INFORMATIVI
@@ -557,6 +558,7 @@ SEXIB2:
                         End With
 
                         ComboBox5Ditta.Text = AddItemsCMB("select * from Tab_Ditte order by Descrizione", ComboBox5Ditta, DITTA)
+                        If CheckBBot5Utente.CheckState = CheckState.Checked Then ComboBox5Ditta.Text = ""
 
                         '_________________REDEFINIZIONI OGGETTI INFORMATIVI
                         LabelCompoNome.Text = e.Node.Parent.Text.ToString

@@ -442,10 +442,10 @@ Partial Public Class Indice
                                     End If
                                 End With
                             Loop
-                            myread1.Close()
                         Else
                             myDictionary.Add(.Item("PrimaryKey").ToString(), .Item("Titolo").ToString())
                         End If
+                        myread1.Close()
 
                     Loop
                 End If
@@ -505,11 +505,11 @@ Partial Public Class Indice
                                 ListView6An.Items.Add(s.Item("IDTabBot"), s.Item("Titolo").ToString,
                                                       ImageIndex:=11)
                             Loop
-                            myread1.Close()
                         Else
                             ' se non esiste il riferimento lo accodo alla lista componenti
                             myDictionary.Add(s.Item("IDTabBot").ToString(), s.Item("Titolo").ToString())
                         End If
+                        myread1.Close()
                     Loop
                 End If
             End With
@@ -585,7 +585,7 @@ Partial Public Class Indice
             ' Only the first selected item is removed, by the KeyID stored in its Name.
             Dim selIndex As Integer = Val(ListView6Req.SelectedItems.Item(0).Name)
             Dim DatSQLD As String = "select * from Tab_Con_RP where IDTabBot = " _
-                & currentIDBot & "and KeyID = " & selIndex
+                & currentIDBot & " and KeyID = " & selIndex
             RemovedaTabCon_ANRP(DatSQLD)
             RiempiComboBox6Req()
         End If
@@ -598,7 +598,7 @@ Partial Public Class Indice
         Else
             Dim selIndex As Integer = Val(ListView6An.SelectedItems.Item(0).Name)
             Dim DatSQLD As String = "select * from Tab_Con_AN where IDTabBot = " _
-                & currentIDBot & "and KeyID = " & selIndex
+                & currentIDBot & " and KeyID = " & selIndex
 
             RemovedaTabCon_ANRP(DatSQLD)
             RiempiComboBox6AN()
@@ -617,7 +617,7 @@ Partial Public Class Indice
                 Dim selIndex As Integer = Val(ListView6Req.Items(i).Name)
                 Dim currentFlag As Boolean = ListView6Req.Items(i).Checked
                 Dim DatSQLD As String = "select * from Tab_Con_RP where IDTabBot = " _
-                & currentIDBot & "and KeyID = " & selIndex
+                & currentIDBot & " and KeyID = " & selIndex
 
                 ChangeChechReq(DatSQLD, currentFlag)
             Next

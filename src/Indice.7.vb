@@ -405,6 +405,7 @@ Partial Public Class Indice
             Next
             TabAdap_CM.Update(TabTable_CM)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 #End Region

@@ -56,7 +56,7 @@ Partial Public Class Indice
                     End If
                 End If
                 If flcopyMul = True Then
-                    AddCompoMul(IDFabbricato_DaRendere, id_subsistema, NodX_SB)
+                    AddCompoMul(IDFabbricato_DaRendere, id_idsubsistema, NodX_SB)
                 End If
             Case "Subsistemi"
                 NodX_SB = NodX_DesPro
