@@ -483,7 +483,7 @@ Public Class ArchivioTests
 
     <Fact>
     Public Sub CopiaNelProgettoGliElementiSpuntatiSottoLOperaScelta()
-        ArchivioDiProva()
+        ArchivioDiProva(RAMO & "UPDATE Subsistemi SET nomesubsistema = 'Impianti d''aria' WHERE IDSubsistema = 2;")
         ' un progetto che ha già un ramo, così le chiavi nuove non sono quelle dell'archivio
         Dim progetto = IO.Path.Combine(IO.Path.GetTempPath(), "progetto-" & Guid.NewGuid().ToString("N") & ".mnp")
         IO.File.Copy(AppPath.Replace("\", "/") & "Template/default.set", progetto)
@@ -500,6 +500,7 @@ Public Class ArchivioTests
         Dim arc = Apri()
         arc.TSPCheck.PerformClick()
         Nodo(arc.TVArchivio, "Strutture").Checked = True
+        Nodo(arc.TVArchivio, "Impianti d'aria").Checked = True
         Dim testi = Messaggi(Sub() arc.TSPToProg.PerformClick())
         Assert.Empty(testi)
 
@@ -512,6 +513,8 @@ Public Class ArchivioTests
         ' i legami puntano alle righe nuove del progetto
         Assert.Equal("Verifica-Resistenza", Valore(progetto, "select b.Titolo || '-' || d.Titolo from Tab_Con_RP l join Tab_Bottoni b on b.IDTabBot = l.IDTabBot join Des_componenti d on d.PrimaryKey = l.KeyID"))
         Assert.Equal("Verifica-Fessure", Valore(progetto, "select b.Titolo || '-' || a.Titolo from Tab_Con_AN l join Tab_Bottoni b on b.IDTabBot = l.IDTabBot join Tab_Bottoni a on a.IDTabBot = l.KeyID"))
+        ' il nome con l'apostrofo si salva com'è
+        Assert.Equal(1L, Valore(progetto, "select count(*) from Subsistemi where nomesubsistema = 'Impianti d''aria'"))
         Chiudi(arc)
         Principale().ChiudiProgetto()
     End Sub

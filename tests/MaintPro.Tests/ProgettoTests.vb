@@ -42,8 +42,9 @@ Public Class ProgettoTests
     <Fact>
     Public Sub DatiGeneraliSalvanoIDatiDellOperaUnaDataScrittaEUnaVuota()
         Dim file = NuovoProgettoDiProva()
-        ' l'opera che l'Indice ha creato aprendo il progetto nuovo
-        Esegui(file, "update Fabbricati set IDOpera = 'Scuola', datacostru = '2001-02-03 00:00:00', dataristru = '2005-06-07 00:00:00' where IDFabbricato = 1")
+        ' l'opera che l'Indice ha creato aprendo il progetto nuovo, con l'ID 2 come dopo averne cancellata una
+        Principale().ChiudiProgetto()
+        Esegui(file, "update Fabbricati set IDFabbricato = 2, IDOpera = 'Scuola', datacostru = '2001-02-03 00:00:00', dataristru = '2005-06-07 00:00:00' where IDFabbricato = 1")
         Principale().ApriProgetto(file)
 
         Principale().MenuGenerale.PerformClick()
