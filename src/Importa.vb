@@ -537,7 +537,7 @@ Module Importa
         cmdControlli = New OleDbCommand(strsql, Mconn)
         rdrControlli = cmdControlli.ExecuteReader
         With rdrControlli
-            If .HasRows = False Then GoTo pippo
+            If .HasRows = False Then GoTo Fine
             While .Read
                 ' Single quotes are doubled so that a description such as "dell'edificio" stays
                 ' inside the SQL literal. The new row takes the original text.
@@ -577,7 +577,7 @@ Module Importa
             End While
             risultato = IDComp
         End With
-pippo:
+Fine:
         rdrControlli.Close()
         Return risultato
     End Function
@@ -604,7 +604,7 @@ pippo:
         cmdControlli.Parameters.AddWithValue("@Descrizione", CStr(If(Mt_Ditta, "")))
         rdrControlli = cmdControlli.ExecuteReader
         With rdrControlli
-            If .HasRows = False Then GoTo pippo
+            If .HasRows = False Then GoTo Fine
             While .Read
                 Dim ValoreTipo As String = Replace(!Descrizione, "'", "''")
                 Dim pdataadapter As OleDbDataAdapter
@@ -642,7 +642,7 @@ pippo:
             End While
             risultato = IDComp
         End With
-pippo:
+Fine:
         rdrControlli.Close()
         Return risultato
     End Function
@@ -661,7 +661,7 @@ pippo:
         cmdControlli = New OleDbCommand(strsql, Mconn)
         rdrControlli = cmdControlli.ExecuteReader
         With rdrControlli
-            If .HasRows = False Then GoTo pippo
+            If .HasRows = False Then GoTo Fine
             While .Read
                 Dim ValoreTipo As String = Replace(!Descrizione, "'", "''")
                 Dim pdataadapter As OleDbDataAdapter
@@ -696,7 +696,7 @@ pippo:
             End While
             risultato = IDComp
         End With
-pippo:
+Fine:
         rdrControlli.Close()
         Return risultato
     End Function
