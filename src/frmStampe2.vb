@@ -113,7 +113,6 @@ Partial Public Class frmStampe
 
         Appo = ""
         ApponTag = ""
-        Tag1 = Tag1
 
         ' And binds tighter than Or, so this branch runs when the table name is empty, or when the
         ' tag with spaces removed is exactly "#" & Tabella & "#" and no field was decoded.
