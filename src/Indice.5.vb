@@ -494,20 +494,19 @@ Partial Public Class Indice
             Dim myDictionary As Dictionary(Of String, String) = New Dictionary(Of String, String)
 
             With myreader
-                Dim s = myreader
                 If .HasRows Then
-                    Do While s.Read
-                        Dim chekCom As String = "select * from Tab_Con_AN where IDTabBot = " & currentIDBot & " and KeyID = " & s.Item("IDTabBot")
+                    Do While .Read
+                        Dim chekCom As String = "select * from Tab_Con_AN where IDTabBot = " & currentIDBot & " and KeyID = " & .Item("IDTabBot")
                         Dim MyComA As New OleDbCommand(chekCom, MyConn)
                         Dim myread1 As OleDbDataReader = MyComA.ExecuteReader
                         If myread1.HasRows Then
                             Do While myread1.Read
-                                ListView6An.Items.Add(s.Item("IDTabBot"), s.Item("Titolo").ToString,
+                                ListView6An.Items.Add(.Item("IDTabBot"), .Item("Titolo").ToString,
                                                       ImageIndex:=11)
                             Loop
                         Else
                             ' se non esiste il riferimento lo accodo alla lista componenti
-                            myDictionary.Add(s.Item("IDTabBot").ToString(), s.Item("Titolo").ToString())
+                            myDictionary.Add(.Item("IDTabBot").ToString(), .Item("Titolo").ToString())
                         End If
                         myread1.Close()
                     Loop
