@@ -1,7 +1,7 @@
 ' Stand-in for the outside RTF template library DLLRTF1 (class DLLRTF1.RtfTagProducer), which
-' can't be had. Written from its callers only (frmStampe.4/5, frmStampe2, frmStampePDA; see
-' shared/notes/rtf.md §1): it fills the ##-tags ("#TABLE/FIELD#") of an RTF template, repeats
-' the rows of dynamic tables, drops unused tables and embeds pictures.
+' can't be had. Written from its callers only (frmStampe.Tag, .TabellaMultipla, .RigheECaselle,
+' frmStampePDA; see shared/notes/rtf.md §1): it fills the ##-tags ("#TABLE/FIELD#") of an RTF
+' template, repeats the rows of dynamic tables, drops unused tables and embeds pictures.
 Option Strict Off
 Option Infer On
 
