@@ -44,7 +44,7 @@ Partial Public Class Indice
                     MsgBox("Sono stati inseriti già 20 elementi!", vbExclamation, "Attenzione")
                     Exit Sub
                 End If
-                If AddSubsistema(CObj(IDFabbricato_DaRendere), id_subsistema, ColoreImm) = True Then
+                If AddSubsistema(IDFabbricato_DaRendere, id_subsistema, ColoreImm) = True Then
                     NodX_SB = NodX_OP.Nodes.Add(id_idsubsistema & " IDSub", id_subsistema, ColoreImm, ColoreImm)
                     NodX_SB.Tag = "Subsistemi"
                     NodX_OP.Expand()
@@ -77,7 +77,7 @@ Partial Public Class Indice
                     MsgBox("Sono stati inseriti già 20 elementi!", vbExclamation, "Attenzione")
                     Exit Sub
                 End If
-                If AddSubsistema(CObj(IDFabbricato_DaRendere), id_subsistema, ColoreImm) = True Then
+                If AddSubsistema(IDFabbricato_DaRendere, id_subsistema, ColoreImm) = True Then
                     NodX_SB = NodX_OP.Nodes.Add(id_idsubsistema & " IDSub", NodX_DesPro.Text, ColoreImm, ColoreImm)
                     NodX_SB.Tag = "Subsistemi"
                     NodX_OP.Expand()
@@ -129,7 +129,7 @@ Partial Public Class Indice
                     MsgBox("Sono stati inseriti già 20 elementi!", vbExclamation, "Attenzione")
                     Exit Sub
                 End If
-                If AddSubsistema(CObj(IDFabbricato_DaRendere), id_subsistema, ColoreImm) = True Then
+                If AddSubsistema(IDFabbricato_DaRendere, id_subsistema, ColoreImm) = True Then
                     NodX_SB = NodX_OP.Nodes.Add(id_idsubsistema & " IDSub", NodX_SB.Text, ColoreImm, ColoreImm)
                     NodX_SB.Tag = "Subsistemi"
                 Else
@@ -199,7 +199,7 @@ Partial Public Class Indice
                     MsgBox("Sono stati inseriti già 20 elementi!", vbExclamation, "Attenzione")
                     Exit Sub
                 End If
-                If AddSubsistema(CObj(IDFabbricato_DaRendere), id_subsistema, ColoreImm) = True Then
+                If AddSubsistema(IDFabbricato_DaRendere, id_subsistema, ColoreImm) = True Then
                     NodX_SB = NodX_OP.Nodes.Add(id_idsubsistema & " IDSub", NodX_SB.Text, ColoreImm, ColoreImm)
                     NodX_SB.Tag = "Subsistemi"
                 Else
@@ -268,7 +268,7 @@ Partial Public Class Indice
         descrizione_sub_arc = AssegnaCampoArc(sqlsub, "descrizione")
         struttura_vuoto_arc = AssegnaCampoArc(sqlsub, "Vuoto")
         id_subsistema = AssegnaCampoArc(sqlsub, "nomesubsistema")
-        If AddSubsistema(CObj(CopyIDFabbricato), id_subsistema, ColoreImm) = True Then
+        If AddSubsistema(CopyIDFabbricato, id_subsistema, ColoreImm) = True Then
             ' The imported subsystem goes under the first root node and always uses image 3.
             NodX_SB = TVIndice.Nodes(0).Nodes.Add(id_idsubsistema & " IDSub", id_subsistema, 3, 3)
             NodX_SB.Tag = "Subsistemi"
