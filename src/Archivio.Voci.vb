@@ -219,11 +219,6 @@ Partial Public Class Archivio
                             TBBot5Euro.DataBindings.Add("Text", TabBottoniBS, "Costo", True, DataSourceUpdateMode.OnPropertyChanged)
                             ComboBox5Cad.DataBindings.Add("Text", TabBottoniBS, "Cadenza", True, DataSourceUpdateMode.OnPropertyChanged)
                             TBBot5Sca.DataBindings.Add("Text", TabBottoniBS, "Scadenza", True, DataSourceUpdateMode.OnPropertyChanged)
-                            ' Checked only after the bindings are added, so CheckState already
-                            ' reflects the bound row.
-                            If CheckBBot5Utente.CheckState = CheckState.Checked Then
-                                ComboBox5Ditta.Text = ""
-                            End If
                             ' These two cadences have no fixed duration, so the duration is
                             ' emptied and locked. The strings must match the items added by
                             ' AddItemsCMB_Cadenza exactly.
@@ -262,6 +257,8 @@ Partial Public Class Archivio
                             ' text; the returned description is then shown. If no ID matches, the
                             ' text becomes "".
                             ComboBox5Ditta.Text = AddItemsCMB("select * from Tab_Ditte order by Descrizione", ComboBox5Ditta, MyDitta)
+                            ' After the fill, which shows the stored Ditta: an entry the user does
+                            ' himself shows none.
                             If CheckBBot5Utente.CheckState = CheckState.Checked Then
                                 ComboBox5Ditta.Text = ""
                             End If
@@ -311,9 +308,6 @@ Partial Public Class Archivio
                             TBBot5Euro.DataBindings.Add("Text", TabBottoniBS, "Costo", True, DataSourceUpdateMode.OnPropertyChanged)
                             ComboBox5Cad.DataBindings.Add("Text", TabBottoniBS, "Cadenza", True, DataSourceUpdateMode.OnPropertyChanged)
                             TBBot5Sca.DataBindings.Add("Text", TabBottoniBS, "Scadenza", True, DataSourceUpdateMode.OnPropertyChanged)
-                            If CheckBBot5Utente.CheckState = CheckState.Checked Then
-                                ComboBox5Ditta.Text = ""
-                            End If
                             If ComboBox5Cad.Text = "A guasto" Or ComboBox5Cad.Text = "Quando occorre" Then
                                 NumericUpDown5Dur.Text = Nothing
                                 NumericUpDown5Dur.Enabled = False
@@ -333,6 +327,8 @@ Partial Public Class Archivio
                                 .Dock = DockStyle.Fill
                             End With
                             ComboBox5Ditta.Text = AddItemsCMB("select * from Tab_Ditte order by Descrizione", ComboBox5Ditta, MyDitta)
+                            ' After the fill, which shows the stored Ditta: an entry the user does
+                            ' himself shows none.
                             If CheckBBot5Utente.CheckState = CheckState.Checked Then
                                 ComboBox5Ditta.Text = ""
                             End If

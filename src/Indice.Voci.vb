@@ -437,7 +437,6 @@ SEXIB2:
                         ComboBox5Cad.DataBindings.Add("Text", TabBottoniBS, "Cadenza", True, DataSourceUpdateMode.OnPropertyChanged)
                         TBBot5Sca.DataBindings.Add("Text", TabBottoniBS, "Scadenza", True, DataSourceUpdateMode.OnPropertyChanged)
 
-                        If CheckBBot5Utente.CheckState = CheckState.Checked Then ComboBox5Ditta.Text = ""
                         ' For the cadences "A guasto" and "Quando occorre", the Durata box is
                         ' blanked and locked. Any other value unlocks it.
                         If ComboBox5Cad.Text = "A guasto" Or ComboBox5Cad.Text = "Quando occorre" Then
@@ -535,7 +534,6 @@ SEXIB2:
                         ComboBox5Cad.DataBindings.Add("Text", TabBottoniBS, "Cadenza", True, DataSourceUpdateMode.OnPropertyChanged)
                         TBBot5Sca.DataBindings.Add("Text", TabBottoniBS, "Scadenza", True, DataSourceUpdateMode.OnPropertyChanged)
 
-                        If CheckBBot5Utente.CheckState = CheckState.Checked Then ComboBox5Ditta.Text = ""
                         If ComboBox5Cad.Text = "A guasto" Or ComboBox5Cad.Text = "Quando occorre" Then
                             NumericUpDown5Dur.Text = Nothing
                             NumericUpDown5Dur.Enabled = False
