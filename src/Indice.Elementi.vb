@@ -398,15 +398,11 @@ Partial Public Class Indice
         End If
         Dim TabComBuil_CM As New OleDbCommandBuilder(TabAdap_CM)
         Dim TabTable_CM As New DataTable
-        Try
-            TabAdap_CM.Fill(TabTable_CM)
-            For Each Mybrow As DataRow In TabTable_CM.Rows
-                Mybrow.Delete()
-            Next
-            TabAdap_CM.Update(TabTable_CM)
-        Catch ex As Exception
-            Throw
-        End Try
+        TabAdap_CM.Fill(TabTable_CM)
+        For Each Mybrow As DataRow In TabTable_CM.Rows
+            Mybrow.Delete()
+        Next
+        TabAdap_CM.Update(TabTable_CM)
     End Sub
 #End Region
 
