@@ -322,15 +322,14 @@ Partial Public Class frmStampe
                                         ' "A guasto" and "Quando occorre" are printed as they are,
                                         ' and x is not used for them. Any other cadence is printed
                                         ' as Periodicita times x plus " giorni". Periodicita 2
-                                        ' with x = "30" gives "60 giorni". A null Periodicita or a
-                                        ' non-numeric x makes this product throw before the
-                                        ' insert's Try.
+                                        ' with x = "30" gives "60 giorni". A null Periodicita counts
+                                        ' as 0.
                                         Select Case stringaT
                                             Case "A guasto", "Quando occorre"
                                                 cad_pr = stringaT
 
                                             Case Else
-                                                cad_pr = (dsao("Periodicita") * x) & " giorni"
+                                                cad_pr = (Val("" & dsao("Periodicita")) * x) & " giorni"
 
                                         End Select
                                         '******************************************************************************************************************
@@ -411,7 +410,7 @@ Partial Public Class frmStampe
                                                 un_bott2 = stringaT
 
                                             Case Else
-                                                un_bott2 = (dsao("Periodicita") * x) & " giorni"
+                                                un_bott2 = (Val("" & dsao("Periodicita")) * x) & " giorni"
 
                                         End Select
 
@@ -496,7 +495,7 @@ Partial Public Class frmStampe
                                                     un_bott1 = stringaT
 
                                                 Case Else
-                                                    un_bott1 = (dsao("Periodicita") * x) & " giorni"
+                                                    un_bott1 = (Val("" & dsao("Periodicita")) * x) & " giorni"
 
                                             End Select
 
@@ -577,7 +576,7 @@ Partial Public Class frmStampe
                                                     un_bott3 = stringaT
 
                                                 Case Else
-                                                    un_bott3 = (dsao("Periodicita") * x) & " giorni"
+                                                    un_bott3 = (Val("" & dsao("Periodicita")) * x) & " giorni"
 
                                             End Select
 

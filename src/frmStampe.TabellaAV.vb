@@ -381,12 +381,10 @@ Partial Public Class frmStampe
                                                 'Attenzione
                                                 nome_cadenza = "Quando occorre"
                                             Case Else
-                                                ' Periodicita is multiplied directly. A null value
-                                                ' therefore throws here, outside the insert's Try,
-                                                ' and the catch around the sheet pass handles it.
+                                                ' A null Periodicita counts as 0.
                                                 ' For example, if ControllaCadenza returns "30" and
                                                 ' Periodicita is 2, Cadenza becomes "60 giorni".
-                                                nome_cadenza = rs11("Periodicita") * conta_cad
+                                                nome_cadenza = Val("" & rs11("Periodicita")) * conta_cad
                                                 nome_cadenza = nome_cadenza & " giorni"
 
                                         End Select
@@ -494,7 +492,7 @@ Partial Public Class frmStampe
                                                 'Attenzione
                                                 nome_cadenza = "Quando occorre"
                                             Case Else
-                                                nome_cadenza = rs11("Periodicita") * conta_cad
+                                                nome_cadenza = Val("" & rs11("Periodicita")) * conta_cad
                                                 nome_cadenza = nome_cadenza & " giorni"
 
                                         End Select
@@ -597,7 +595,7 @@ Partial Public Class frmStampe
 
                                                     nome_cadenza = "Quando occorre"
                                                 Case Else
-                                                    nome_cadenza = rs11("Periodicita") * conta_cad
+                                                    nome_cadenza = Val("" & rs11("Periodicita")) * conta_cad
                                                     nome_cadenza = nome_cadenza & " giorni"
 
                                             End Select
@@ -689,7 +687,7 @@ Partial Public Class frmStampe
 
                                                     nome_cadenza = "Quando occorre"
                                                 Case Else
-                                                    nome_cadenza = rs11("Periodicita") * conta_cad
+                                                    nome_cadenza = Val("" & rs11("Periodicita")) * conta_cad
                                                     nome_cadenza = nome_cadenza & " giorni"
 
                                             End Select

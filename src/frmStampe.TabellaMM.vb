@@ -677,10 +677,8 @@ Partial Public Class frmStampe
                                                 ' ControllaCadenza through late binding, so a
                                                 ' numeric string factor is converted. For example,
                                                 ' Periodicita 2 and a factor of "30" give 60, stored
-                                                ' as "60 giorni". A null Periodicita or a
-                                                ' non-numeric factor throws outside the inner Try,
-                                                ' and the Try at 371 catches it.
-                                                Durata = ckschesecondcont("Periodicita") * PeriodicitaS
+                                                ' as "60 giorni". A null Periodicita counts as 0.
+                                                Durata = Val("" & ckschesecondcont("Periodicita")) * PeriodicitaS
                                                 Durata = Durata & " giorni"
                                         End Select
                                         ' A missing due date prints as today. The date is turned
@@ -772,7 +770,7 @@ Partial Public Class frmStampe
                                             Case "Quando occorre"
                                                 Durata = "Quando occorre"
                                             Case Else
-                                                Durata = ckschesecondcont("Periodicita") * PeriodicitaS
+                                                Durata = Val("" & ckschesecondcont("Periodicita")) * PeriodicitaS
                                                 Durata = Durata & " giorni"
                                         End Select
                                         If ckschesecondcont("Scadenza") Is DBNull.Value Then
@@ -859,7 +857,7 @@ Partial Public Class frmStampe
                                             Case "Quando occorre"
                                                 Durata = "Quando occorre"
                                             Case Else
-                                                Durata = ckschesecondins("Periodicita") * PeriodicitaS
+                                                Durata = Val("" & ckschesecondins("Periodicita")) * PeriodicitaS
                                                 Durata = Durata & " giorni"
                                         End Select
                                         If ckschesecondins("Scadenza") Is DBNull.Value Then
@@ -941,7 +939,7 @@ Partial Public Class frmStampe
                                             Case "Quando occorre"
                                                 Durata = "Quando occorre"
                                             Case Else
-                                                Durata = ckschesecondins("Periodicita") * PeriodicitaS
+                                                Durata = Val("" & ckschesecondins("Periodicita")) * PeriodicitaS
                                                 Durata = Durata & " giorni"
                                         End Select
                                         If ckschesecondins("Scadenza") Is DBNull.Value Then

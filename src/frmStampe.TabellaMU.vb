@@ -345,10 +345,9 @@ Partial Public Class frmStampe
                                 Else
                                     ' Any other cadence is Periodicita times the unit from
                                     ' ControllaCadenza, expressed in days. For example,
-                                    ' Periodicita 2 and a unit of 30 give "60 giorni". This runs
-                                    ' outside the Try, so a conversion error here ends the whole
-                                    ' method instead of showing a message.
-                                    cadenzahh = dtrCont.Item("Periodicita") * Unita_misura
+                                    ' Periodicita 2 and a unit of 30 give "60 giorni". A null
+                                    ' Periodicita counts as 0.
+                                    cadenzahh = Val("" & dtrCont.Item("Periodicita")) * Unita_misura
                                     cadenzahh = cadenzahh & " giorni"
                                 End If
                                 Dim scagli As Date
@@ -426,7 +425,7 @@ Partial Public Class frmStampe
                                 Else
                                     ' Same day calculation as above. For example, Periodicita 3
                                     ' and a unit of 7 give "21 giorni".
-                                    cadenzahh = dtrContDit.Item("Periodicita") * Unita_misura
+                                    cadenzahh = Val("" & dtrContDit.Item("Periodicita")) * Unita_misura
                                     cadenzahh = cadenzahh & " giorni"
                                 End If
                                 Dim scagli As Date

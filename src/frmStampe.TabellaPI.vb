@@ -115,9 +115,8 @@ Partial Public Class frmStampe
                                     Case Else
                                         ' Implicit conversion multiplies the row's Periodicita by
                                         ' the numeric text from ControllaCadenza, e.g. 2 and "30"
-                                        ' give "60 giorni". Cadence text that does not convert
-                                        ' throws here, outside the Try.
-                                        COM_Em_Gg = Control_Bt("Periodicita") * COM_Stampa_Periodicita
+                                        ' give "60 giorni". A null Periodicita counts as 0.
+                                        COM_Em_Gg = Val("" & Control_Bt("Periodicita")) * COM_Stampa_Periodicita
                                         COM_Em_Gg = COM_Em_Gg & " giorni"
                                 End Select
 

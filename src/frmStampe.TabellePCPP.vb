@@ -136,9 +136,8 @@ Partial Public Class frmStampe
                                             ' Periodicita is multiplied by the string factor from
                                             ' ControllaCadenza through late-bound conversion. For
                                             ' example, Periodicita 2 and factor "30" give "60
-                                            ' giorni". A null Periodicita or a non-numeric factor
-                                            ' throws here, and the outer Catch skips the row.
-                                            Cad_Stampa = Readtb("Periodicita") * cadenza_def
+                                            ' giorni". A null Periodicita counts as 0.
+                                            Cad_Stampa = Val("" & Readtb("Periodicita")) * cadenza_def
                                             Cad_Stampa &= " giorni"
                                     End Select
                                     Dim Scadenza As Date
@@ -385,7 +384,7 @@ Partial Public Class frmStampe
                                                             Cad_Stampa = "Quando occorre"
 
                                                         Case Else
-                                                            Cad_Stampa = Readsh("Periodicita") * cadenza_def
+                                                            Cad_Stampa = Val("" & Readsh("Periodicita")) * cadenza_def
                                                             Cad_Stampa &= " giorni"
                                                     End Select
 

@@ -117,6 +117,22 @@ Public Class StampeTests
     End Sub
 
     <Fact>
+    Public Sub UnaVoceSenzaPeriodicitaStampaZeroGiorniInOgniStampa()
+        Dim file = ProgettoConElementi()
+        ' controlli e interventi senza periodicità, come arrivano da Importa
+        Esegui(file, "update Tab_Bottoni set Periodicita = null where IDBottoni in ('B_cont', 'B_inma')")
+        Dim stampe = ApriStampe()
+
+        Assert.Empty(Stampa(stampe, "Ck_si", "Ck_sp", "Ck_mm", "Ck_mu", "Ck_av", "Ck_av_co", "Ck_av_in", "Ck_ar", "Ck_ar_co", "Ck_ar_in"))
+
+        For Each suffisso In {"_pi.RTF", "_pp.RTF", "_mm.RTF", "_mu.RTF", "_av.RTF", "_ar.RTF"}
+            Assert.Contains("0 giorni", Documento(suffisso))
+        Next
+        stampe.TSPEsci.PerformClick()
+        Principale().ChiudiProgetto()
+    End Sub
+
+    <Fact>
     Public Sub CostiNelPeriodoConIlTotaleEFineAnteriorAInizioRifiutata()
         Dim file = ProgettoConElementi()
         ' un controllo che scade dopo il periodo
